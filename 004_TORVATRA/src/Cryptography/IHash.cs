@@ -1,0 +1,7 @@
+namespace TORVATRA.Cryptography
+{
+	public interface IHash
+	{
+		byte[] ComputeHash( byte[] buffer );
+	}
+}

@@ -1,0 +1,142 @@
+using TORVATRA.Common;
+namespace TORVATRA.Error
+{
+    /// <summary>
+    /// パラメータ類のエラーを示す列挙型
+    /// </summary>
+    public enum CommonType : int
+    {
+        /// <summary>
+        /// パラメータのNullもしくは空文字列を示す。
+        /// </summary>
+        ArgumentNull = 1,
+        /// <summary>
+        /// パラメータの空を示す。
+        /// </summary>
+        ArgumentEmpty = 2,
+        /// <summary>
+        /// パラメータの範囲を示す。
+        /// </summary>
+        ArgumentRange = 3,
+        /// <summary>
+        /// パラメータの型を示す。
+        /// </summary>
+        ArgumentType = 4,
+        /// <summary>
+        /// パラメータの解析を示す。
+        /// </summary>
+        ArgumentParse = 5,
+        /// <summary>
+        /// パラメータのXML解析を示す。
+        /// </summary>
+        ArgumentXMLPerse = 7,
+        /// <summary>
+        /// パラメータの変換を示す。
+        /// </summary>
+        ArgumentConvert = 8,
+        /// <summary>
+        /// パラメータが期待値と異なることを示す。
+        /// </summary>
+        ArgumentMissMatch = 9,
+        /// <summary>
+        /// パラメータのNullもしくは空文字列を示す。
+        /// </summary>
+        ParameterNull = 11,
+        /// <summary>
+        /// パラメータの空を示す。
+        /// </summary>
+        ParameterEmpty = 12,
+        /// <summary>
+        /// パラメータの範囲を示す。
+        /// </summary>
+        ParameterRange = 13,
+        /// <summary>
+        /// パラメータの型を示す。
+        /// </summary>
+        ParameterType = 14,
+        /// <summary>
+        /// パラメータの解析を示す。
+        /// </summary>
+        ParameterParse = 15,
+        /// <summary>
+        /// パラメータのXML解析を示す。
+        /// </summary>
+        ParameterXMLPerse = 17,
+        /// <summary>
+        /// パラメータの変換を示す。
+        /// </summary>
+        ParameterConvert = 18,
+        /// <summary>
+        /// パラメータが期待値と異なることを示す。
+        /// </summary>
+        ParameterMissMatch = 19,
+        /// <summary>
+        /// XMLパース自体に失敗したことを示す。
+        /// </summary>
+        XMLParseError = 20,
+        /// <summary>
+        /// XMLパース時、期待するElement名がXMLファイル内に存在しなかったことを示す。
+        /// </summary>
+        XMLElementNotFound = 21,
+        /// <summary>
+        /// XMLパース時、期待するAttribute名がXMLファイル内に存在しなかったことを示す。
+        /// </summary>
+        XMLAttributeNotFound = 22,
+        /// <summary>
+        /// XMLパース時、期待するAttribueの値が空だったことを示す。
+        /// </summary>
+        XMLValueEmpty = 23,
+        /// <summary>
+        /// ファイルの読み込みに失敗したことを示す。
+        /// </summary>
+        FileReadFailed = 30,
+        /// <summary>
+        /// ファイルの書き出しに失敗したことを示す。
+        /// </summary>
+        FileWriteFailed = 31,
+        /// <summary>
+        /// ファイルの削除に失敗したことを示す。
+        /// </summary>
+        FileDeleteFailed = 32,
+        /// <summary>
+        /// ディレクトリの作成に失敗したことを示す。
+        /// </summary>
+        CreateDirectory = 33,
+        /// <summary>
+        /// ファイルのアクセス許可に失敗したことを示す。
+        /// </summary>
+        FileUnauthorizedAccessException = 34,
+        /// <summary>
+        /// ファイルのセキュリィティで引っかかったことを示す。
+        /// </summary>
+        FileSecurityException = 35,
+        /// <summary>
+        /// ファイルの絶対パスが長すぎたことを示す。
+        /// </summary>
+        FilePathTooLongException = 36,
+        /// <summary>
+        /// ファイルIOにて一般的なエラーだったことを示す。
+        /// </summary>
+        FileIOException = 37,
+        /// <summary>
+        /// WMVファイルではないファイルをWMVファイルとして扱おうとしたことを示す。
+        /// </summary>
+        FileNotWMV = 38,
+        /// <summary>
+        /// ネットワークなどの通信関係のエラーを示す。
+        /// </summary>
+        NetworkError = 40,
+        /// <summary>
+        /// メディア再生中のエラーなどを示す
+        /// </summary>
+        PlayError = 50,
+        /// <summary>
+        /// 捕捉された例外であることを示す
+        /// </summary>
+        CatchException = 99,
+        /// <summary>
+        /// その他のエラーを示す。
+        /// </summary>
+        Other = 9999,
+    }
+}

@@ -1,0 +1,11 @@
+namespace TORVATRA.Error
+{
+    public interface IArgumentError
+    {
+        string ArgumentName { get; }
+
+        int ArgumentNumber { get; }
+
+        CommonType Type { get; }
+    }
+}
