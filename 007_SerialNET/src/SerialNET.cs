@@ -792,7 +792,10 @@ namespace SerialNET
 							InfraRed = true;
 						}
 
-						DTR = m_dtr;
+						if ((m_handshake & Handshake.DTR) != Handshake.DTR)
+						{
+							DTR = m_dtr; // the DCB hands DTR to the handshake otherwise
+						}
 					}
 					catch (Exception e)
 					{
