@@ -9,6 +9,7 @@ Public Class StartTests
         Dim refusal As Exception = Nothing
         Dim handler As ThreadExceptionEventHandler = Sub(s, e) refusal = e.Exception
         AddHandler Application.ThreadException, handler
+        Meter.SetLicensed(False)
         Dim form As New torvatra.form1()
         Try
             Assert.Equal(New Size(200, 100), form.PictureBox1.Image.Size)

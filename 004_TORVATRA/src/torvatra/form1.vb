@@ -1265,8 +1265,8 @@ Public Class form1
 
     Private Sub MenuItem7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem7.Click
         ' Delete the file if it exists. 
-        If System.IO.File.Exists("\My Documents\log.txt") = True Then
-            System.IO.File.Delete("\My Documents\log.txt")
+        If System.IO.File.Exists("\my documents\log.txt") = True Then
+            System.IO.File.Delete("\my documents\log.txt")
         End If
     End Sub
 
