@@ -47,6 +47,7 @@ namespace SerialNET
 			string packet;
 			CallbackWrapper wrapper;
 
+			// the writer lives as long as the reader: m_close_port ends it
 			m_stop_write = false;
 			m_write_thread = new Thread(new ThreadStart(m_write_func));
 			m_write_thread.Start();
