@@ -173,6 +173,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub ClearDeletesTheLog()
+        Directory.CreateDirectory("/my documents")
         File.WriteAllText(Meter.LogFile, "01:02:03,1.030" & vbCrLf)
         Using meter As New Meter()
             meter.Form.MenuItem7.PerformClick()
