@@ -135,6 +135,50 @@ namespace TORVATRA.Error
         /// </summary>
         CatchException = 99,
         /// <summary>
+        /// パラメータの値が誤っていることを示す。
+        /// </summary>
+        ArgumentError = 10,
+        /// <summary>
+        /// 解析に必要な値が無いことを示す。
+        /// </summary>
+        PARSE_MISSING = 16,
+        /// <summary>
+        /// 解析した値が取り得ない値であることを示す。
+        /// </summary>
+        PARSE_MISTYPE = 29,
+        /// <summary>
+        /// XMLパース自体に失敗したことを示す。
+        /// </summary>
+        XmlParseError = XMLParseError,
+        /// <summary>
+        /// XMLパース時、期待するElement名がXMLファイル内に存在しなかったことを示す。
+        /// </summary>
+        XmlElementNothing = XMLElementNotFound,
+        /// <summary>
+        /// XMLのルート要素が無いことを示す。
+        /// </summary>
+        XmlRootNothing = 24,
+        /// <summary>
+        /// XMLの値が誤っていることを示す。
+        /// </summary>
+        XmlValueError = 25,
+        /// <summary>
+        /// XMLのcontent要素の解析に失敗したことを示す。
+        /// </summary>
+        XmlContentParseError = 26,
+        /// <summary>
+        /// 処理の1番目の段階で失敗したことを示す。
+        /// </summary>
+        No1 = 41,
+        /// <summary>
+        /// 処理の2番目の段階で失敗したことを示す。
+        /// </summary>
+        No2 = 42,
+        /// <summary>
+        /// 処理の3番目の段階で失敗したことを示す。
+        /// </summary>
+        No3 = 43,
+        /// <summary>
         /// その他のエラーを示す。
         /// </summary>
         Other = 9999,

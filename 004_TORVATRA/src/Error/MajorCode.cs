@@ -45,5 +45,17 @@ namespace TORVATRA.Error
         /// その他のエラーであることを示す
         /// </summary>
         Other = 9,
+        /// <summary>
+        /// Webサーバとの連携に関するエラーであることを示す
+        /// </summary>
+        WWW = 10,
+        /// <summary>
+        /// ローカル再生に関するエラーであることを示す
+        /// </summary>
+        Local = 11,
+        /// <summary>
+        /// プレーヤーに関するエラーであることを示す
+        /// </summary>
+        Player = 12,
     }
 }

@@ -41,5 +41,33 @@ namespace TORVATRA.Error
         /// <see cref="MajorCode.Playlist"/>に関する、以上の分類のどれにも属さないエラーであることを示す。
         /// </summary>
         Other,
+        /// <summary>
+        /// 初期化処理で起きたエラーであることを示す
+        /// </summary>
+        Initialize,
+        /// <summary>
+        /// 設定で起きたエラーであることを示す
+        /// </summary>
+        Settings,
+        /// <summary>
+        /// Modelで起きたエラーであることを示す
+        /// </summary>
+        Model,
+        /// <summary>
+        /// ビデオオンデマンドのコンテンツ特有のエラーであることを示す
+        /// </summary>
+        VOD,
+        /// <summary>
+        /// ストリーミングのコンテンツ特有のエラーであることを示す
+        /// </summary>
+        Streaming,
+        /// <summary>
+        /// プロモーション動画特有のエラーであることを示す
+        /// </summary>
+        Promotion,
+        /// <summary>
+        /// LOD Live特有のエラーであることを示す
+        /// </summary>
+        AKB48GroupLODLive,
     }
 }

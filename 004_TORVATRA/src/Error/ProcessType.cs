@@ -73,6 +73,17 @@ namespace TORVATRA.Error
         CaptionsPresenterViewModel = 87,
         CaptionListViewModel = 88,
         LicenseProcessSettings = 90,
+        INITPARAM = InitParam,
+        CreatePlaylist = IPlaylist,
+        CreatePlaylistItem = IPlaylistItem,
+        URINuvLodSetting = IPlayInfo,
+        LocalLiveStreamingSetting = IPlayUri,
+        CreateLocalPlayerInfo = PlayerInfo,
+        WEBAPI_ABSTR = AbstractWebAPIModel,
+        WEBAPI_LICENSE = GetLicenseUIDModel,
+        WEBAPI_PLAY = GetPurchasedPlayInfoModel,
+        LOGINMODEL = LoginModel,
+        WEBINIT_PARAM = WebLoginUri,
         Other = 99,
     }
 }

@@ -1,6 +1,5 @@
 using System.Collections.Generic;
 
-using TORVATRA.Message;
 using TORVATRA.Util;
 using TORVATRA.Log;
 using TORVATRA.Error;
