@@ -15,7 +15,12 @@ namespace TORVATRA.Player.Settings
         /// <summary>
         /// Actionをパラメータとして付け加えるやり方
         /// </summary>
-        PARAM
+        PARAM,
+
+        /// <summary>
+        /// ブラウザ版のサーバ：ActionをURLのパスとして付け加える
+        /// </summary>
+        Browser = URL,
     }      
 
     /// <summary>

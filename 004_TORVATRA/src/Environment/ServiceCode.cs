@@ -10,18 +10,22 @@ namespace TORVATRA.Environment
             Silverlight4 = 4,
             Silverlight5 = 5,
             WinStoreApp = 2,
+            TORVATRA_Silverlight = 6,
         }
 
         public enum Language : int
         {
             Japanese = 1,
             English = 2,
+            JP = Japanese,
         }
 
         public enum RunType : int
         {
             Browser = 1,
             Install = 2,
+            Browser_SL = Browser,
+            Local_SL = Install,
         }
 
         public enum ServiceType : int
@@ -34,6 +38,19 @@ namespace TORVATRA.Environment
             NetTV = 7,
             DMMCH = 8,
             R18COM = 9,
+            Normal = TORVATRA,
+            Free = 10,
+            FreeFC = 11,
+            WANIBOX = 12,
+            TORVATRALive = 13,
+            CalnoNia = 14,
+            ALVERO = 15,
+            TELMETIA = 16,
+            AldaTra = 17,
+            Calritra = 18,
+            IxviRelDotCom = 19,
+            Dorrorel = 20,
+            DMMBBTV = 21,
         }
 
         static public void Initialize(

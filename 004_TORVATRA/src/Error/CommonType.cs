@@ -166,6 +166,39 @@ namespace TORVATRA.Error
         /// XMLのcontent要素の解析に失敗したことを示す。
         /// </summary>
         XmlContentParseError = 26,
+        MediaElement = 51,
+        Media = 52,
+        NotSmoothStreaming = 53,
+        NotConnected = 54,
+        ErrorMessage = 55,
+        MessageExceptionError = 56,
+        PlayInfoParseError = 57,
+        WebInitParameterError = 58,
+        SuccessMethodException = 59,
+        RetryCountOver = 60,
+        SampleSetManipulationError = 61,
+        TransitionFailureOfType = 62,
+        PARTS_CHECKSUM = 63,
+        PMM_ERR_HTTP = 64,
+        PMM_ERR_XML = 65,
+        OTHER_URL_ERROR = 66,
+        NETWORK_ERROR = NetworkError,
+        WebAPINetworkError = NetworkError,
+        XMLPARSE = XMLParseError,
+        OutOfRange = ArgumentRange,
+        Type = ArgumentType,
+        InstanceCastError = ArgumentType,
+        Invalid = ArgumentMissMatch,
+        ElementObjectNotFound = XMLElementNotFound,
+        DefaultException = CatchException,
+        /// <summary>
+        /// WebAPIが返したエラーコードに足す基数を示す。
+        /// </summary>
+        WebAPIErrorStart = 1000,
+        /// <summary>
+        /// OpenAPIが返したエラーコードに足す基数を示す。
+        /// </summary>
+        OPENAPI_ERROR = 2000,
         /// <summary>
         /// 処理の1番目の段階で失敗したことを示す。
         /// </summary>

@@ -45,6 +45,16 @@ namespace TORVATRA.Util
             return result;
         }
 
+        public static string getValue(this XElement element, XmlStrings.Node node, bool isMust = false)
+        {
+            return getValue(element, node.ConvertString(), isMust);
+        }
+
+        public static int getIntValue(this XElement element, XmlStrings.Node node, bool isMust = false)
+        {
+            return getIntValue(element, node.ConvertString(), isMust);
+        }
+
         private static readonly ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.Initialize, MinorCode.Common, ProcessType.XMLUtil);
     }
 }

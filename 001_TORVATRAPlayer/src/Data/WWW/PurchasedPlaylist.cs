@@ -18,12 +18,22 @@ namespace TORVATRA.Player.Data.WWW
             if (String.IsNullOrWhiteSpace(text)) { throw new Error.ArgumentEmptyAssert("text", 0, _errorType); }
 
             this.Item = new ObservableCollection<IPlaylistItem>();
+            Add(text);
+        }
+
+        /// <summary>
+        /// 続きのプレイリストXMLの項目を加えます。項目が無ければリストの終わりです。
+        /// </summary>
+        public void Add(string text)
+        {
             try
             {
+                int count = this.Item.Count;
                 foreach (XElement n in XElement.Parse(text).Descendants("item"))
                 {
                     this.Item.Add(new PurchasedPlaylistItem(this, n));
                 }
+                this.IsEndOfList = this.Item.Count == count;
             }
             catch (Error.CommonError)
             {
@@ -37,6 +47,9 @@ namespace TORVATRA.Player.Data.WWW
 
         /// <summary>プレイリストの再生コンテンツ一覧</summary>
         public IList<IPlaylistItem> Item { get; private set; }
+
+        /// <summary>プレイリストの終わりまで取得したか</summary>
+        public bool IsEndOfList { get; set; }
 
         /// <summary>プレイリスト名</summary>
         public string Name { get { return "Purchased"; } }

@@ -63,11 +63,39 @@ namespace TORVATRA.Player.Data.WWW
         /// <summary>再生情報</summary>
         public IPlayInfo PlayInfo { get; set; }
 
-        /// <summary>再生可能状況</summary>
-        public bool IsPlay { get; set; }
+        private bool _isPlay;
+        /// <summary>再生可能状況。変わると PlayChackChangedProc を呼びます。</summary>
+        public bool IsPlay
+        {
+            get { return this._isPlay; }
+            set
+            {
+                this._isPlay = value;
+                if (PurchasedPlaylistItem.PlayChackChangedProc != null)
+                {
+                    PurchasedPlaylistItem.PlayChackChangedProc();
+                }
+            }
+        }
+
+        /// <summary>再生可能状況の変化を受け取る処理（null なら通知しません）</summary>
+        static public Func<object> PlayChackChangedProc { private get; set; }
 
         /// <summary>親プレイリスト</summary>
         public IPlaylist Parent { get; private set; }
+
+        /// <summary>
+        /// この項目に続くプレイリスト（nextlist）のリクエストパラメータ。isFirst ならこの項目から含めます。
+        /// </summary>
+        public IDictionary<string, string> getPlaylistRequestParameter(bool isFirst = true)
+        {
+            IDictionary<string, string> parameter = new Dictionary<string, string>();
+            parameter.Add("pid", this.ProductID);
+            parameter.Add("shop", this.Shop);
+            parameter.Add("index", this.Index.ToString());
+            parameter.Add("first", isFirst ? "1" : "0");
+            return parameter;
+        }
 
         /// <summary>購入動画の再生情報を取得するリクエストパラメータ</summary>
         public IDictionary<string, string> getPurchasedPlayInfoRequestParameter()

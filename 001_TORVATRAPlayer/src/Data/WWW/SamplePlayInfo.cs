@@ -20,6 +20,9 @@ namespace TORVATRA.Player.Data.WWW
         /// <summary>再生URIの一覧</summary>
         public IList<IPlayUri> PlayUris { get; private set; }
 
+        /// <summary>ライセンスサーバURI（サンプルのライセンスサーバ取得で設定されます）</summary>
+        public System.Uri LisenseServerUri { get; set; }
+
         /// <summary>親プレイリストアイテム</summary>
         public IPlaylistItem Parent { get; private set; }
     }

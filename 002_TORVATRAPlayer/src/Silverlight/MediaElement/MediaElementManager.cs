@@ -4,7 +4,6 @@ using TORVATRA.Log;
 using Microsoft.Web.Media.SmoothStreaming;
 using TORVATRA.Error;
 using TORVATRA.Common;
-using TORVATRA.Error.ValidationError;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Setting;
 using TORVATRA.Player.SmoothStreaming;

@@ -8,7 +8,7 @@ using TORVATRA.Player.Silverlight.Model.WebAPI;
 using TORVATRA.Player.Silverlight.ViewModel;
 using System.Windows.Threading;
 
-namespace TORVATRA.Player.Silverlight.Model
+namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 {
 	/// <summary>
 	/// メディア管理クラス

@@ -12,7 +12,7 @@ using TORVATRA.Player.Data.WWW;
 using TORVATRA.Player.Silverlight.MediaElement;
 using TORVATRA.Player.Silverlight.ViewModel;
 
-namespace TORVATRA.Player.Silverlight.Model
+namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 {
 	/// <summary>
 	/// メディア管理クラス

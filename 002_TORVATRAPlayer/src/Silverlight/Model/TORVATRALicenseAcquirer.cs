@@ -3,6 +3,7 @@ using System.IO;
 using System.Net;
 using System.Text;
 using System.Xml;
+using System.Windows.Media;
 using TORVATRA.Error;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;

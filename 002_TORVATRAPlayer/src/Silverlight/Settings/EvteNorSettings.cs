@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.IO.IsolatedStorage;
 using TORVATRA.Environment;
-using TORVATRA.Util.StringConvertUtil;
+using static TORVATRA.Util.StringConvertUtil;
 using TORVATRA.Player.Data;
 
 namespace TORVATRA.Player.Silverlight.Settings {

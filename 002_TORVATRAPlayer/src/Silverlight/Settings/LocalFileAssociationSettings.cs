@@ -115,9 +115,9 @@ namespace TORVATRA.Player.Silverlight.Settings{
 					break;
 				}
 
-                if(File.Exists(resourcePath))
+                if(System.IO.File.Exists(resourcePath))
 				{
-					var stream = File.Open(resourcePath, FileMode.Open);
+					var stream = System.IO.File.Open(resourcePath, FileMode.Open);
 					StreamReader streamReader = new StreamReader(stream);
 					// Only the first line of the file is read, as a full file path. It is used
 					// only if that file exists.
@@ -127,7 +127,7 @@ namespace TORVATRA.Player.Silverlight.Settings{
 					stream.Close();
 					stream.Dispose();
 
-					if(!String.IsNullOrWhiteSpace(picked) && File.Exists(picked))
+					if(!String.IsNullOrWhiteSpace(picked) && System.IO.File.Exists(picked))
 					{
 						CurrentPath = Path.GetDirectoryName(picked) + '/';
 						FileName = Path.GetFileName(picked);

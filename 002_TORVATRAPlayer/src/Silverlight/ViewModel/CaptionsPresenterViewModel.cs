@@ -6,7 +6,6 @@ using System.Windows.Controls;
 using System.Windows.Media;
 using TORVATRA.Common;
 using TORVATRA.Error;
-using TORVATRA.IO;
 using TORVATRA.Log;
 using TORVATRA.Player.AdvancedSystemFormat;
 using TORVATRA.Player.Data;
@@ -16,7 +15,6 @@ using TORVATRA.Player.Silverlight.Model.WebAPI;
 using TORVATRA.Player.Silverlight.Settings;
 using Microsoft.SilverlightMediaFramework.Core.Accessibility.Captions;
 using Microsoft.SilverlightMediaFramework.Core.Accessibility.Controls;
-using Microsoft.SilverlightMediaFramework.Plugins.Primitives;
 using Microsoft.SilverlightMediaFramework.Utilities.Extensions;
 using Microsoft.Web.Media.SmoothStreaming;
 

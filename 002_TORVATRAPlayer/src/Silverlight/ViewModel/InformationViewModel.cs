@@ -1,6 +1,5 @@
 using System;
 using System.Windows.Controls;
-using System.Windows.Interactivity;
 
 using TORVATRA.Common;
 using TORVATRA.Error;

@@ -1,12 +1,9 @@
-using TORVATRA.ContentRestriction;
 using TORVATRA.Environment;
 using TORVATRA.Error;
 using TORVATRA.File;
 using TORVATRA.Log;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Data.WWW;
-using TORVATRA.Player.JavaScript;
-using TORVATRA.Player.Model.MediaPlayer.PlayList;
 using TORVATRA.Player.Settings;
 using TORVATRA.Player.Setting;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
@@ -50,7 +47,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
         /// <param name="control"></param>
         /// <param name="webserverSettings"></param>
         /// <param name="licenseProcessSettings"></param>
-        public MainBrowserViewModel(Control control, IWebServerSettings webserverSettings, ILicenseProcessSettings licenseProcessSettings, StartupEventArgs args)
+        public MainBrowserViewModel(System.Windows.Controls.Control control, IWebServerSettings webserverSettings, ILicenseProcessSettings licenseProcessSettings, StartupEventArgs args)
             : base(control, webserverSettings, licenseProcessSettings)
         {
             if (control == null)

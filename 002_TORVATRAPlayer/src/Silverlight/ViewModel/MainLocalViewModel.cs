@@ -3,17 +3,14 @@ using TORVATRA.File;
 using TORVATRA.Log;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Data.Local;
-using TORVATRA.Player.Model.MediaPlayer.Animation;
 using TORVATRA.Player.Settings;
 using TORVATRA.Player.Setting;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
 using TORVATRA.Player.Silverlight.Settings;
-using TORVATRA.Player.Wrapper;
 using TORVATRA.Util;
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using TORVATRA.Player.Silverlight.Data;
 
 namespace TORVATRA.Player.Silverlight.ViewModel
 {
@@ -61,7 +58,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
         /// <param name="control"></param>
         /// <param name="webserverSettings"></param>
         /// <param name="licenseProcessSettings"></param>
-        public MainLocalViewModel(Control control,
+        public MainLocalViewModel(System.Windows.Controls.Control control,
                                   IWebServerSettings webserverSettings,
                                   ILicenseProcessSettings licenseProcessSettings,
                                   ILocalFolderPathSettings localFolderPathSettings)

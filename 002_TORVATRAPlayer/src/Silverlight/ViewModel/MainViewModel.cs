@@ -22,9 +22,6 @@ using TORVATRA.Player.Silverlight.View;
 using TORVATRA.Player.Settings;
 using TORVATRA.Player.SmoothStreaming;
 using TORVATRA.Player.ViewModel;
-using Microsoft.SilverlightMediaFramework.Core;
-using Microsoft.SilverlightMediaFramework.Core.Media;
-using Microsoft.SilverlightMediaFramework.Utilities;
 
 namespace TORVATRA.Player.Silverlight.ViewModel
 {
@@ -63,7 +60,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
         private SettingViewModel _settingViewModel;
 
         /// <summary>コントローラ</summary>
-        protected Control _control;
+        protected System.Windows.Controls.Control _control;
 
         #endregion フィールド
 
@@ -130,7 +127,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
         /// <param name="control">コントローラ</param>
         /// <param name="webserverSettings">サーバー関連の設定</param>
         /// <param name="licenseProcessSettings">ライセンス処理に関する設定</param>
-        public MainViewModel(Control control, IWebServerSettings webserverSettings, ILicenseProcessSettings licenseProcessSettings)
+        public MainViewModel(System.Windows.Controls.Control control, IWebServerSettings webserverSettings, ILicenseProcessSettings licenseProcessSettings)
         {
             // OSVersion is initialised before the argument checks, so it is set even when the
             // constructor throws. Any platform that is not MacOSX is treated as WindowsNT.

@@ -4,12 +4,8 @@ using TORVATRA.Common;
 using TORVATRA.Error;
 using TORVATRA.Log;
 using TORVATRA.Player.Data;
-using TORVATRA.Player.Silverlight.API;
 using TORVATRA.Player.Silverlight.Model;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
-using TORVATRA.Player.Silverlight.Properties;
-using TORVATRA.Player.Silverlight.Utility;
-using TORVATRA.Utility;
 using TORVATRA.Player.Data.WWW;
 using System.Windows.Controls;
 

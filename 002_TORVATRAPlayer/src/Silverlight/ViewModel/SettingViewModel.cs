@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
-using System.Windows.Interactivity;
 using TORVATRA.Common;
 using TORVATRA.Environment;
 using TORVATRA.Error;
@@ -9,9 +8,6 @@ using TORVATRA.Log;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.Model;
-using TORVATRA.Player.Silverlight.Properties;
-using TORVATRA.Player.Silverlight.Utility;
-using TORVATRA.Utility;
 
 namespace TORVATRA.Player.Silverlight.ViewModel
 {

@@ -10,9 +10,6 @@ using TORVATRA.Player.Data;
 using TORVATRA.Player.Data.WWW;
 using TORVATRA.Player.Silverlight.Model;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
-using TORVATRA.Player.Silverlight.Properties;
-using TORVATRA.Player.Silverlight.Utility;
-using TORVATRA.Utility;
 using System.Collections;
 
 namespace TORVATRA.Player.Silverlight.ViewModel

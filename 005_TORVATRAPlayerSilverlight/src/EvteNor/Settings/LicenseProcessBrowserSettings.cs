@@ -10,7 +10,6 @@ using TORVATRA.Player.Data.WWW;
 using TORVATRA.Player.Silverlight.Setting;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
-using TORVATRA.Player.Silverlight.Service.Worker;
 
 #endregion 使用
 

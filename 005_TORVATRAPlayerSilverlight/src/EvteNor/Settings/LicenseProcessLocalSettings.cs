@@ -11,7 +11,6 @@ using TORVATRA.Player.Data.Local;
 using TORVATRA.Player.Silverlight.Setting;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
-using TORVATRA.Player.Silverlight.Service.Worker;
 
 #endregion
 

@@ -15,7 +15,6 @@ using TORVATRA.Player.Silverlight.Util;
 using TORVATRA.Player.Silverlight.Setting;
 using TORVATRA.Player.Silverlight.ViewModel;
 using TORVATRA.Player.Data.Local;
-using TORVATRA.Player.Silverlight.Service.Worker;
 
 namespace TORVATRA.Player.Silverlight.EvteNor.ViewModel
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using Microsoft.SilverlightMediaFramework.Core;
 using TORVATRA.Common;
 using TORVATRA.Error;
 using TORVATRA.Log;

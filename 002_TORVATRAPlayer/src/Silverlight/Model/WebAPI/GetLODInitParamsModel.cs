@@ -94,7 +94,7 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                 dict["List"] = build_list;
 
                 InitParams initParams = InitParams.UpdateInstance(dict);
-                PlayItem firstItem = initParams.Playlist.Item[initParams.FirstPlay];
+                Data.IPlaylistItem firstItem = initParams.Playlist.Item[initParams.FirstPlay];
 
                 _succsessProc.Invoke();
             }

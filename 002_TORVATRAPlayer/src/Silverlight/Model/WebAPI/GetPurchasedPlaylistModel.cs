@@ -4,6 +4,7 @@ using TORVATRA.Error;
 using TORVATRA.Log;
 using TORVATRA.Player.Data.WWW;
 using TORVATRA.Player.Model.WebAPI;
+using TORVATRA.Player.Settings;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
 

@@ -8,7 +8,6 @@ using TORVATRA.Player.Settings;
 using TORVATRA.Player.Model.WebAPI;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
-using TORVATRA.Web;
 
 namespace TORVATRA.Player.Silverlight.Model.WebAPI
 {

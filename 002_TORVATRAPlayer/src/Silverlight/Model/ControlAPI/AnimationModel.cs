@@ -1,0 +1,63 @@
+using TORVATRA.Common;
+using TORVATRA.Error;
+using TORVATRA.Log;
+using TORVATRA.Player.Silverlight.ViewModel;
+using Microsoft.Web.Media.SmoothStreaming;
+
+namespace TORVATRA.Player.Silverlight.Model.ControlAPI
+{
+	/// <summary>
+	/// 読み込み中アニメーションを止める操作
+	/// </summary>
+	public interface IMediaAnimation
+	{
+		void Stop();
+	}
+
+	/// <summary>
+	/// 読み込み中アニメーション（通信中、メディアを開いている、バッファ中、ライセンス取得中）の表示を担当
+	/// </summary>
+	public class AnimationModel : ViewModelBase, IMediaAnimation
+	{
+		private static Logger log = new Logger(typeof(AnimationModel));
+		private static ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.CONTROL, MinorCode.ZZZEMPTY, ProcessType.AnimationModel);
+
+		/// <summary>通信中を示す状態（メディアの状態ではない）</summary>
+		public const int Communicating = -1;
+
+		private MainViewModel _mainViewModel;
+
+		public AnimationModel(MainViewModel mainViewModel)
+		{
+			if (mainViewModel == null) { throw new ArgumentNullAssert("mainViewModel", 0, _errorType); }
+			_mainViewModel = mainViewModel;
+			State = SmoothStreamingMediaElementState.Closed;
+		}
+
+		/// <summary>アニメーション表示中か</summary>
+		public bool IsRunning { get; private set; }
+
+		/// <summary>表示中のアニメーションの状態（通信中は -1、それ以外はメディアの状態）</summary>
+		public int State { get; private set; }
+
+		/// <summary>
+		/// 状態に合ったアニメーションを始めます。
+		/// </summary>
+		/// <param name="state">-1（通信中）またはメディアの状態</param>
+		public void Start(int state)
+		{
+			log.Debug("アニメーション開始 state=" + state);
+			State = state;
+			IsRunning = true;
+			RaisePropertyChanged("State");
+			RaisePropertyChanged("IsRunning");
+		}
+
+		/// <summary>アニメーションを止めます。</summary>
+		public void Stop()
+		{
+			IsRunning = false;
+			RaisePropertyChanged("IsRunning");
+		}
+	}
+}

@@ -1,0 +1,50 @@
+using System.Windows;
+using System.Windows.Browser;
+using TORVATRA.Error;
+using TORVATRA.Log;
+using TORVATRA.Player.Silverlight.ViewModel;
+
+namespace TORVATRA.Player.Silverlight.Model.ControlAPI
+{
+	/// <summary>
+	/// フルスクリーン切り替えと、動画に合わせたウィンドウサイズ変更を担当
+	/// </summary>
+	public class ChangeDisplayModeModel
+	{
+		private static Logger log = new Logger(typeof(ChangeDisplayModeModel));
+		private static ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.CONTROL, MinorCode.ZZZEMPTY, ProcessType.DISPLAYSETTING);
+
+		private MainViewModel _mainViewModel;
+
+		public ChangeDisplayModeModel(MainViewModel mainViewModel)
+		{
+			if (mainViewModel == null) { throw new ArgumentNullAssert("mainViewModel", 0, _errorType); }
+			_mainViewModel = mainViewModel;
+		}
+
+		/// <summary>フルスクリーンと通常表示を切り替えます。</summary>
+		public void ChangeDisplayMode(object sender = null)
+		{
+			var content = Application.Current.Host.Content;
+			content.IsFullScreen = !content.IsFullScreen;
+			log.Debug("表示モード変更 fullscreen=" + content.IsFullScreen);
+		}
+
+		/// <summary>ブラウザ外実行時、ウィンドウを動画の本来のサイズにします。</summary>
+		public void ChangeWindowsSize()
+		{
+			var media = _mainViewModel.MediaElement;
+			if (media == null || !media.IsOpen || media.NaturalVideoWidth <= 0 || media.NaturalVideoHeight <= 0) return;
+			Application.Current.MainWindow.Width = media.NaturalVideoWidth;
+			Application.Current.MainWindow.Height = media.NaturalVideoHeight;
+		}
+
+		/// <summary>ブラウザ上の実行時、ページのプレーヤーを動画の本来のサイズにします。</summary>
+		public void ChangeBrowserWindowsSize()
+		{
+			var media = _mainViewModel.MediaElement;
+			if (media == null || !media.IsOpen || media.NaturalVideoWidth <= 0 || media.NaturalVideoHeight <= 0) return;
+			HtmlPage.Window.Invoke("resizePlayer", new object[] { media.NaturalVideoWidth, media.NaturalVideoHeight });
+		}
+	}
+}

@@ -1,0 +1,265 @@
+// Stand-in for the Silverlight controls and panels that the player's views and code use (the core
+// controls, the sdk's Label and ChildWindow, OpenFileDialog). Plain: properties keep their values,
+// panels keep their children, nothing is drawn; a child window's Show and Close only change its state.
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.IO;
+using System.Linq;
+using System.Windows.Media;
+
+namespace System.Windows.Controls
+{
+    public class Control : FrameworkElement
+    {
+        public Brush Foreground { get; set; }
+        public Brush Background { get; set; }
+        public double FontSize { get; set; }
+        public bool IsEnabled { get; set; }
+        public Control() { IsEnabled = true; FontSize = 11; }
+    }
+
+    public class ContentControl : Control
+    {
+        private object content;
+        public object Content
+        {
+            get { return content; }
+            set { content = value; FrameworkElement e = value as FrameworkElement; if (e != null) e.Parent = this; }
+        }
+    }
+
+    public class UserControl : Control
+    {
+        private UIElement content;
+        public UIElement Content
+        {
+            get { return content; }
+            set { content = value; FrameworkElement e = value as FrameworkElement; if (e != null) e.Parent = this; }
+        }
+    }
+
+    /// <summary>The children of a panel; adding one makes the panel its parent.</summary>
+    public class UIElementCollection : Collection<UIElement>
+    {
+        private readonly FrameworkElement owner;
+        internal UIElementCollection(FrameworkElement owner) { this.owner = owner; }
+
+        protected override void InsertItem(int index, UIElement item)
+        {
+            base.InsertItem(index, item);
+            FrameworkElement e = item as FrameworkElement;
+            if (e != null) e.Parent = owner;
+        }
+    }
+
+    public class Panel : FrameworkElement
+    {
+        public Panel() { Children = new UIElementCollection(this); }
+        public UIElementCollection Children { get; private set; }
+        public Brush Background { get; set; }
+    }
+
+    public class Grid : Panel
+    {
+        public static readonly DependencyProperty ColumnProperty = new DependencyProperty("Column");
+    }
+
+    public class RowDefinition : DependencyObject
+    {
+    }
+
+    public enum Orientation { Vertical, Horizontal }
+
+    public class StackPanel : Panel
+    {
+        public Orientation Orientation { get; set; }
+    }
+
+    public class Border : FrameworkElement
+    {
+        private UIElement child;
+        public UIElement Child
+        {
+            get { return child; }
+            set { child = value; FrameworkElement e = value as FrameworkElement; if (e != null) e.Parent = this; }
+        }
+    }
+
+    public class TextBlock : FrameworkElement
+    {
+        public string Text { get; set; }
+        public Brush Foreground { get; set; }
+        public double FontSize { get; set; }
+        public TextWrapping TextWrapping { get; set; }
+    }
+
+    public class Button : Primitives.ButtonBase
+    {
+    }
+
+    public class HyperlinkButton : Primitives.ButtonBase
+    {
+        public Uri NavigateUri { get; set; }
+        public string TargetName { get; set; }
+    }
+
+    public class Label : ContentControl
+    {
+    }
+
+    public class ItemsControl : Control
+    {
+        public ItemsControl() { Items = new List<object>(); }
+
+        private IEnumerable itemsSource;
+        /// <summary>The items' source; its items become Items.</summary>
+        public IEnumerable ItemsSource
+        {
+            get { return itemsSource; }
+            set { itemsSource = value; Items = value == null ? new List<object>() : value.Cast<object>().ToList(); }
+        }
+
+        public IList<object> Items { get; private set; }
+    }
+
+    public class ListBox : ItemsControl
+    {
+        public ListBox() { SelectedIndex = -1; }
+        public object SelectedItem { get; set; }
+        public int SelectedIndex { get; set; }
+    }
+
+    public class ScrollViewer : ContentControl
+    {
+        public double VerticalOffset { get; private set; }
+        public void ScrollToVerticalOffset(double offset) { VerticalOffset = offset; }
+    }
+
+    public class Slider : Primitives.RangeBase
+    {
+    }
+
+    public class ToolTip : ContentControl
+    {
+    }
+
+    public delegate void LoadCompletedEventHandler(object sender, Navigation.NavigationEventArgs e);
+
+    /// <summary>An embedded browser: it shows no page; setting Source reports the load as completed, on the dispatcher.</summary>
+    public class WebBrowser : FrameworkElement
+    {
+        private Uri source;
+        public Uri Source
+        {
+            get { return source; }
+            set
+            {
+                source = value;
+                Dispatcher.BeginInvoke(() => { if (LoadCompleted != null) LoadCompleted(this, new Navigation.NavigationEventArgs(value)); });
+            }
+        }
+
+        public event LoadCompletedEventHandler LoadCompleted;
+    }
+
+    /// <summary>A modal window over the page. Show opens it, Close or DialogResult closes it.</summary>
+    public class ChildWindow : ContentControl
+    {
+        public bool IsOpen { get; private set; }
+        public string Title { get; set; }
+
+        private bool? dialogResult;
+        public bool? DialogResult
+        {
+            get { return dialogResult; }
+            set { dialogResult = value; Close(); }
+        }
+
+        public event EventHandler Closed;
+
+        public void Show() { IsOpen = true; }
+
+        public void Close()
+        {
+            if (!IsOpen) return;
+            IsOpen = false;
+            if (Closed != null) Closed(this, EventArgs.Empty);
+        }
+    }
+
+    /// <summary>The file dialog: the file it answers with is the one the runtime's host chose (SilverlightRuntime.ChosenFile).</summary>
+    public class OpenFileDialog
+    {
+        public string Filter { get; set; }
+        public bool Multiselect { get; set; }
+        public FileInfo File { get; private set; }
+
+        public bool? ShowDialog()
+        {
+            string path = SilverlightRuntime.ChosenFile;
+            File = string.IsNullOrEmpty(path) ? null : new FileInfo(path);
+            return File != null;
+        }
+    }
+}
+
+namespace System.Windows.Controls.Primitives
+{
+    public class ButtonBase : ContentControl
+    {
+    }
+
+    public class ToggleButton : ButtonBase
+    {
+        public ToggleButton() { IsChecked = false; }
+        public bool? IsChecked { get; set; }
+    }
+
+    public class RangeBase : Control
+    {
+        public RangeBase() { Maximum = 1; }
+        public double Minimum { get; set; }
+        public double Maximum { get; set; }
+
+        private double value;
+        public double Value
+        {
+            get { return value; }
+            set
+            {
+                double old = this.value;
+                this.value = Math.Max(Minimum, Math.Min(Maximum, value));
+                if (old != this.value && ValueChanged != null) ValueChanged(this, new RoutedPropertyChangedEventArgs<double>(old, this.value));
+            }
+        }
+
+        public event RoutedPropertyChangedEventHandler<double> ValueChanged;
+    }
+
+    public class Thumb : Control
+    {
+    }
+}
+
+namespace System.Windows
+{
+    public delegate void RoutedPropertyChangedEventHandler<T>(object sender, RoutedPropertyChangedEventArgs<T> e);
+
+    public class RoutedPropertyChangedEventArgs<T> : RoutedEventArgs
+    {
+        public RoutedPropertyChangedEventArgs(T oldValue, T newValue) { OldValue = oldValue; NewValue = newValue; }
+        public T OldValue { get; private set; }
+        public T NewValue { get; private set; }
+    }
+}
+
+namespace System.Windows.Navigation
+{
+    public class NavigationEventArgs : EventArgs
+    {
+        public NavigationEventArgs(Uri uri) { Uri = uri; }
+        public Uri Uri { get; private set; }
+    }
+}

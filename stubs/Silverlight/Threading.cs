@@ -1,0 +1,71 @@
+// Stand-in for Silverlight's Dispatcher and DispatcherTimer. Plain: the dispatcher queues what it is
+// given and runs it, in order, when the host pumps it (SilverlightRuntime.DoEvents); a timer queues its
+// Tick on the dispatcher at its interval.
+using System;
+using System.Collections.Generic;
+using System.Threading;
+
+namespace System.Windows.Threading
+{
+    public class Dispatcher
+    {
+        private static readonly Dispatcher main = new Dispatcher();
+        internal static Dispatcher Main { get { return main; } }
+
+        private readonly Queue<Delegate> queue = new Queue<Delegate>();
+        private Thread thread;
+
+        public bool CheckAccess() { return thread == null || thread == Thread.CurrentThread; }
+
+        public void BeginInvoke(Action a) { Enqueue(a); }
+
+        public void BeginInvoke(Delegate d, params object[] args) { Enqueue(args.Length == 0 ? d : (Action)(() => d.DynamicInvoke(args))); }
+
+        private void Enqueue(Delegate d)
+        {
+            lock (queue) { queue.Enqueue(d); Monitor.PulseAll(queue); }
+        }
+
+        /// <summary>Runs what is queued, and what that queues, until the queue has stayed empty for the given time.</summary>
+        internal void Run(TimeSpan idle)
+        {
+            thread = Thread.CurrentThread;
+            while (true)
+            {
+                Delegate next;
+                lock (queue)
+                {
+                    if (queue.Count == 0 && !Monitor.Wait(queue, idle)) return;
+                    if (queue.Count == 0) continue;
+                    next = queue.Dequeue();
+                }
+                try { next.DynamicInvoke(); }
+                catch (System.Reflection.TargetInvocationException e)
+                {
+                    if (Application.Current == null || !Application.Current.OnUnhandledException(e.InnerException)) throw e.InnerException;
+                }
+            }
+        }
+    }
+
+    public class DispatcherTimer
+    {
+        private Timer timer;
+
+        public TimeSpan Interval { get; set; }
+        public bool IsEnabled { get { return timer != null; } }
+        public event EventHandler Tick;
+
+        public void Start()
+        {
+            Stop();
+            long ms = Math.Max(1, (long)Interval.TotalMilliseconds);
+            timer = new Timer(o => Dispatcher.Main.BeginInvoke(() => { if (IsEnabled && Tick != null) Tick(this, EventArgs.Empty); }), null, ms, ms);
+        }
+
+        public void Stop()
+        {
+            if (timer != null) { timer.Dispose(); timer = null; }
+        }
+    }
+}

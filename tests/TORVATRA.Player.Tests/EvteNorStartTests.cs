@@ -1,0 +1,56 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Windows;
+using System.Windows.Browser;
+using Microsoft.Web.Media.SmoothStreaming;
+using TORVATRA.Player.Silverlight.Control;
+using TORVATRA.Player.Silverlight.EvteNor;
+using TORVATRA.Player.Silverlight.EvteNor.ViewModel;
+using TORVATRA.Player.Silverlight.View;
+using TORVATRA.Player.Silverlight.ViewModel;
+using Xunit;
+
+public class EvteNorStartTests
+{
+	static EvteNorStartTests()
+	{
+		System.Environment.SetEnvironmentVariable("SILVERLIGHT_SETTINGS", Path.Combine(Path.GetTempPath(), "torvatra-settings-" + Guid.NewGuid().ToString("N") + ".xml"));
+	}
+
+	static Player Start(bool outOfBrowser, Dictionary<string, string> initParams)
+	{
+		SilverlightRuntime.OutOfBrowser = outOfBrowser;
+		App app = new App();
+		SilverlightRuntime.Start(app, initParams);
+		SilverlightRuntime.DoEvents(TimeSpan.FromMilliseconds(100));
+		return Assert.IsType<Player>(app.RootVisual);
+	}
+
+	[Fact]
+	public void InTheBrowserThePlayerViewHasItsElementsAndTheBrowserViewModel()
+	{
+		Player player = Start(false, new Dictionary<string, string>
+		{
+			{ "Action", "sample" },
+			{ "List", "<list><item><name>Trailer</name><url>http://127.0.0.1:9/t.isml/Manifest</url></item></list>" },
+		});
+
+		Assert.IsType<MainBrowserViewModel>(player.DataContext);
+		Assert.IsType<SmoothStreamingMediaElement>(player.FindName("mediaElement"));
+		Assert.IsType<SeekBarSlider>(player.FindName("SeekBar"));
+		Assert.IsType<VolumeButton>(player.FindName("volumeButton"));
+		Assert.IsType<PlayList>(player.FindName("PlayListWindow"));
+		Assert.IsType<System.Windows.Media.Animation.Storyboard>(player.FindName("licensing_animation"));
+		Assert.Contains("resizePlayer(640, 480)", HtmlPage.Window.Calls);
+	}
+
+	[Fact]
+	public void OutOfTheBrowserTheDataContextIsTheLocalViewModel()
+	{
+		Player player = Start(true, new Dictionary<string, string>());
+
+		Assert.IsType<MainLocalSilverlightViewModel>(player.DataContext);
+		Assert.IsType<SmoothStreamingMediaElement>(player.FindName("mediaElement"));
+	}
+}
