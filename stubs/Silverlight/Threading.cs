@@ -12,18 +12,14 @@ namespace System.Windows.Threading
         private static readonly Dispatcher main = new Dispatcher();
         internal static Dispatcher Main { get { return main; } }
 
-        private readonly Queue<Delegate> queue = new Queue<Delegate>();
+        private readonly Queue<Action> queue = new Queue<Action>();
         private Thread thread;
 
         public bool CheckAccess() { return thread == null || thread == Thread.CurrentThread; }
 
-        public void BeginInvoke(Action a) { Enqueue(a); }
-
-        public void BeginInvoke(Delegate d, params object[] args) { Enqueue(args.Length == 0 ? d : (Action)(() => d.DynamicInvoke(args))); }
-
-        private void Enqueue(Delegate d)
+        public void BeginInvoke(Action a)
         {
-            lock (queue) { queue.Enqueue(d); Monitor.PulseAll(queue); }
+            lock (queue) { queue.Enqueue(a); Monitor.PulseAll(queue); }
         }
 
         /// <summary>Runs what is queued, and what that queues, until the queue has stayed empty for the given time.</summary>
@@ -32,17 +28,17 @@ namespace System.Windows.Threading
             thread = Thread.CurrentThread;
             while (true)
             {
-                Delegate next;
+                Action next;
                 lock (queue)
                 {
                     if (queue.Count == 0 && !Monitor.Wait(queue, idle)) return;
                     if (queue.Count == 0) continue;
                     next = queue.Dequeue();
                 }
-                try { next.DynamicInvoke(); }
-                catch (System.Reflection.TargetInvocationException e)
+                try { next(); }
+                catch (Exception e)
                 {
-                    if (Application.Current == null || !Application.Current.OnUnhandledException(e.InnerException)) throw e.InnerException;
+                    if (Application.Current == null || !Application.Current.OnUnhandledException(e)) throw;
                 }
             }
         }

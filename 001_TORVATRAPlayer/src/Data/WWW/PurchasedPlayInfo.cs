@@ -26,8 +26,7 @@ namespace TORVATRA.Player.Data.WWW
             string license = xml.getValue("license_url");
             this.LisenseServerUri = string.IsNullOrWhiteSpace(license) ? null : new Uri(license);
             this.IsFlagMP4 = "1".Equals(xml.getValue("mp4"));
-            this.PlayUris = xml.Descendants("url").Select(u => (IPlayUri)new StreamingPlayUri(new Uri(u.Value.Trim()),
-                u.Attribute("bitrate") == null ? 0 : int.Parse(u.Attribute("bitrate").Value))).ToList();
+            this.PlayUris = xml.Descendants("url").Select(u => (IPlayUri)new StreamingPlayUri(u)).ToList();
             if (this.PlayUris.Count == 0) { throw new Error.ArgumentEmptyAssert("Play urls", 1, _errorType); }
             this.SelectPlayUri = this.PlayUris[0];
         }

@@ -32,8 +32,7 @@ namespace TORVATRA.Player.Data.WWW
                 name = item.getValue("name", false);
                 foreach (XElement url in item.Elements("url"))
                 {
-                    XAttribute bitrate = url.Attribute("bitrate");
-                    uris.Add(new StreamingPlayUri(new Uri(url.Value.Trim()), bitrate == null ? 0 : int.Parse(bitrate.Value)));
+                    uris.Add(new StreamingPlayUri(url));
                 }
             }
             catch (Exception e)

@@ -14,6 +14,12 @@ namespace TORVATRA.Player.Data.WWW
             this.Bitrate = bitrate;
         }
 
+        /// <summary>XMLの url 要素（bitrate 属性はkbps、省略時は0）から作ります。</summary>
+        internal StreamingPlayUri(System.Xml.Linq.XElement url)
+            : this(new Uri(url.Value.Trim()), url.Attribute("bitrate") == null ? 0 : int.Parse(url.Attribute("bitrate").Value))
+        {
+        }
+
         /// <summary>再生URL</summary>
         public Uri Url { get; private set; }
 

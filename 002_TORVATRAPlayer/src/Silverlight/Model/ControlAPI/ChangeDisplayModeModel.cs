@@ -2,6 +2,7 @@ using System.Windows;
 using System.Windows.Browser;
 using TORVATRA.Error;
 using TORVATRA.Log;
+using TORVATRA.Player.SmoothStreaming;
 using TORVATRA.Player.Silverlight.ViewModel;
 
 namespace TORVATRA.Player.Silverlight.Model.ControlAPI
@@ -33,8 +34,8 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		/// <summary>ブラウザ外実行時、ウィンドウを動画の本来のサイズにします。</summary>
 		public void ChangeWindowsSize()
 		{
-			var media = _mainViewModel.MediaElement;
-			if (media == null || !media.IsOpen || media.NaturalVideoWidth <= 0 || media.NaturalVideoHeight <= 0) return;
+			var media = OpenVideo();
+			if (media == null) return;
 			Application.Current.MainWindow.Width = media.NaturalVideoWidth;
 			Application.Current.MainWindow.Height = media.NaturalVideoHeight;
 		}
@@ -42,9 +43,16 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		/// <summary>ブラウザ上の実行時、ページのプレーヤーを動画の本来のサイズにします。</summary>
 		public void ChangeBrowserWindowsSize()
 		{
-			var media = _mainViewModel.MediaElement;
-			if (media == null || !media.IsOpen || media.NaturalVideoWidth <= 0 || media.NaturalVideoHeight <= 0) return;
+			var media = OpenVideo();
+			if (media == null) return;
 			HtmlPage.Window.Invoke("resizePlayer", new object[] { media.NaturalVideoWidth, media.NaturalVideoHeight });
+		}
+
+		/// <summary>開いていて本来のサイズが分かる動画（無ければ null）</summary>
+		private IMediaElementManager OpenVideo()
+		{
+			var media = _mainViewModel.MediaElement;
+			return media == null || !media.IsOpen || media.NaturalVideoWidth <= 0 || media.NaturalVideoHeight <= 0 ? null : media;
 		}
 	}
 }
