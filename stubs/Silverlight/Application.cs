@@ -118,9 +118,14 @@ namespace System.Windows
     public enum MessageBoxButton { OK, OKCancel }
     public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2 }
 
-    /// <summary>Shows nothing: the text goes to standard error and the answer is OK.</summary>
+    /// <summary>Shows nothing: the text goes to standard error and to Shown, and the answer is OK.</summary>
     public static class MessageBox
     {
+        private static readonly List<string> shown = new List<string>();
+
+        /// <summary>The texts shown so far, oldest first.</summary>
+        public static IList<string> Shown { get { lock (shown) return shown.ToList(); } }
+
         public static MessageBoxResult Show(string messageBoxText)
         {
             return Show(messageBoxText, "", MessageBoxButton.OK);
@@ -129,6 +134,7 @@ namespace System.Windows
         public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button)
         {
             Console.Error.WriteLine("MessageBox: " + messageBoxText);
+            lock (shown) shown.Add(messageBoxText);
             return MessageBoxResult.OK;
         }
     }
@@ -155,10 +161,16 @@ namespace System.Windows
             catch (Exception e) { if (!application.OnUnhandledException(e)) throw; }
         }
 
-        /// <summary>Runs the dispatcher's queue until it has stayed empty for the given time.</summary>
-        public static void DoEvents(TimeSpan idle)
+        /// <summary>Runs the dispatcher's queue until it has stayed empty for the given time, at most for the limit.</summary>
+        public static void DoEvents(TimeSpan idle, TimeSpan limit)
         {
-            Dispatcher.Main.Run(idle);
+            Dispatcher.Main.Run(idle, limit, () => false);
+        }
+
+        /// <summary>Runs the dispatcher's queue until the condition holds (true) or the time limit has passed (false).</summary>
+        public static bool DoEventsUntil(Func<bool> condition, TimeSpan limit)
+        {
+            return Dispatcher.Main.Run(limit, limit, condition);
         }
     }
 }

@@ -1,6 +1,7 @@
 // Stand-in for the Silverlight controls and panels that the player's views and code use (the core
 // controls, the sdk's Label and ChildWindow, OpenFileDialog). Plain: properties keep their values,
 // panels keep their children, nothing is drawn; a child window's Show and Close only change its state.
+// Buttons, toggles, lists and sliders raise the events that a user's input (UserInput) raises.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -124,11 +125,37 @@ namespace System.Windows.Controls
         public IList<object> Items { get; private set; }
     }
 
+    public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
+
+    public class SelectionChangedEventArgs : RoutedEventArgs
+    {
+    }
+
+    /// <summary>A list whose selected item and index follow each other; a change raises SelectionChanged.</summary>
     public class ListBox : ItemsControl
     {
-        public ListBox() { SelectedIndex = -1; }
-        public object SelectedItem { get; set; }
-        public int SelectedIndex { get; set; }
+        private object selectedItem;
+        public object SelectedItem
+        {
+            get { return selectedItem; }
+            set
+            {
+                int index = value == null ? -1 : Items.IndexOf(value);
+                if (index < 0) value = null;
+                if (Equals(selectedItem, value)) return;
+                selectedItem = value;
+                OnValueChanged("SelectedItem");
+                if (SelectionChanged != null) SelectionChanged(this, new SelectionChangedEventArgs { OriginalSource = this });
+            }
+        }
+
+        public int SelectedIndex
+        {
+            get { return selectedItem == null ? -1 : Items.IndexOf(selectedItem); }
+            set { SelectedItem = value >= 0 && value < Items.Count ? Items[value] : null; }
+        }
+
+        public event SelectionChangedEventHandler SelectionChanged;
     }
 
     public class ScrollViewer : ContentControl
@@ -207,14 +234,45 @@ namespace System.Windows.Controls
 
 namespace System.Windows.Controls.Primitives
 {
+    /// <summary>A button: a click raises Click and runs its Command when the command can run.</summary>
     public class ButtonBase : ContentControl
     {
+        public System.Windows.Input.ICommand Command { get; set; }
+        public object CommandParameter { get; set; }
+        public event RoutedEventHandler Click;
+
+        internal virtual void OnClick()
+        {
+            if (Click != null) Click(this, new RoutedEventArgs { OriginalSource = this });
+            if (Command != null && Command.CanExecute(CommandParameter)) Command.Execute(CommandParameter);
+        }
     }
 
+    /// <summary>A button that is checked or not: a click toggles it; each change raises Checked or Unchecked.</summary>
     public class ToggleButton : ButtonBase
     {
-        public ToggleButton() { IsChecked = false; }
-        public bool? IsChecked { get; set; }
+        private bool? isChecked = false;
+        public bool? IsChecked
+        {
+            get { return isChecked; }
+            set
+            {
+                if (isChecked == value) return;
+                isChecked = value;
+                OnValueChanged("IsChecked");
+                RoutedEventHandler handler = value == true ? Checked : value == false ? Unchecked : null;
+                if (handler != null) handler(this, new RoutedEventArgs { OriginalSource = this });
+            }
+        }
+
+        public event RoutedEventHandler Checked;
+        public event RoutedEventHandler Unchecked;
+
+        internal override void OnClick()
+        {
+            IsChecked = IsChecked != true;
+            base.OnClick();
+        }
     }
 
     public class RangeBase : Control
@@ -231,15 +289,27 @@ namespace System.Windows.Controls.Primitives
             {
                 double old = this.value;
                 this.value = Math.Max(Minimum, Math.Min(Maximum, value));
-                if (old != this.value && ValueChanged != null) ValueChanged(this, new RoutedPropertyChangedEventArgs<double>(old, this.value));
+                if (old == this.value) return;
+                OnValueChanged("Value");
+                if (ValueChanged != null) ValueChanged(this, new RoutedPropertyChangedEventArgs<double>(old, this.value));
             }
         }
 
         public event RoutedPropertyChangedEventHandler<double> ValueChanged;
     }
 
+    public delegate void DragStartedEventHandler(object sender, DragStartedEventArgs e);
+    public delegate void DragCompletedEventHandler(object sender, DragCompletedEventArgs e);
+    public class DragStartedEventArgs : RoutedEventArgs { }
+    public class DragCompletedEventArgs : RoutedEventArgs { }
+
+    /// <summary>A slider's thumb: a user's drag raises DragStarted, then DragCompleted.</summary>
     public class Thumb : Control
     {
+        public event DragStartedEventHandler DragStarted;
+        public event DragCompletedEventHandler DragCompleted;
+        internal void OnDragStarted() { if (DragStarted != null) DragStarted(this, new DragStartedEventArgs { OriginalSource = this }); }
+        internal void OnDragCompleted() { if (DragCompleted != null) DragCompleted(this, new DragCompletedEventArgs { OriginalSource = this }); }
     }
 }
 

@@ -1,8 +1,10 @@
 // Stand-in for Silverlight's element base classes (DependencyObject, UIElement, FrameworkElement)
 // and their value types. Plain: properties keep their values, events are raised when the project's
-// code or the XAML loader causes them, nothing is laid out or drawn.
+// code, the XAML loader or a user's input (UserInput) causes them, nothing is laid out or drawn.
 using System;
 using System.Collections.Generic;
+using System.Windows.Data;
+using System.Windows.Input;
 using System.Windows.Threading;
 
 namespace System.Windows
@@ -53,6 +55,19 @@ namespace System.Windows
     {
         internal DependencyProperty(string name) { Name = name; }
         public string Name { get; private set; }
+        internal object DefaultValue { get; private set; }
+
+        public static DependencyProperty Register(string name, Type propertyType, Type ownerType, PropertyMetadata typeMetadata)
+        {
+            object defaultValue = typeMetadata != null ? typeMetadata.DefaultValue : propertyType.IsValueType ? Activator.CreateInstance(propertyType) : null;
+            return new DependencyProperty(name) { DefaultValue = defaultValue };
+        }
+    }
+
+    public class PropertyMetadata
+    {
+        public PropertyMetadata(object defaultValue) { DefaultValue = defaultValue; }
+        public object DefaultValue { get; private set; }
     }
 
     public class DependencyObject
@@ -66,10 +81,19 @@ namespace System.Windows
         public object GetValue(DependencyProperty dp)
         {
             object value;
-            return values.TryGetValue(dp, out value) ? value : null;
+            return values.TryGetValue(dp, out value) ? value : dp.DefaultValue;
         }
 
-        public void SetValue(DependencyProperty dp, object value) { values[dp] = value; }
+        public void SetValue(DependencyProperty dp, object value)
+        {
+            bool changed = !Equals(GetValue(dp), value);
+            values[dp] = value;
+            if (changed) OnValueChanged(dp.Name);
+        }
+
+        /// <summary>Raised when a property that a user can change (and a two-way binding writes back) has changed.</summary>
+        internal event Action<string> ValueChanged;
+        internal void OnValueChanged(string property) { if (ValueChanged != null) ValueChanged(property); }
     }
 
     public delegate void RoutedEventHandler(object sender, RoutedEventArgs e);
@@ -110,6 +134,26 @@ namespace System.Windows
         }
 
         public static readonly RoutedEvent MouseLeftButtonDownEvent = new RoutedEvent("MouseLeftButtonDown");
+
+        public bool AllowDrop { get; set; }
+        public event KeyEventHandler KeyDown;
+        public event MouseEventHandler MouseMove;
+        public event MouseEventHandler MouseEnter;
+        public event MouseEventHandler MouseLeave;
+        public event MouseButtonEventHandler MouseLeftButtonDown;
+        public event DragEventHandler Drop;
+
+        internal void OnKeyDown(KeyEventArgs e) { if (KeyDown != null) KeyDown(this, e); }
+        internal void OnMouseMove(MouseEventArgs e) { if (MouseMove != null) MouseMove(this, e); }
+        internal void OnMouseEnter(MouseEventArgs e) { if (MouseEnter != null) MouseEnter(this, e); }
+        internal void OnMouseLeave(MouseEventArgs e) { if (MouseLeave != null) MouseLeave(this, e); }
+        internal void OnDrop(DragEventArgs e) { if (AllowDrop && Drop != null) Drop(this, e); }
+
+        internal void OnMouseLeftButtonDown(MouseButtonEventArgs e)
+        {
+            if (MouseLeftButtonDown != null) MouseLeftButtonDown(this, e);
+            RaiseEvent(MouseLeftButtonDownEvent, e);
+        }
     }
 
     public sealed class RoutedEvent
@@ -144,11 +188,30 @@ namespace System.Windows
                 FrameworkElement parent = Parent as FrameworkElement;
                 return parent == null ? null : parent.DataContext;
             }
-            set { dataContext = value; }
+            set
+            {
+                if (dataContext == value) return;
+                dataContext = value;
+                ForTree(this, e => e.Bindings.ForEach(b => b.Refresh()));
+            }
         }
 
+        /// <summary>The bindings written on this element or on the triggers and actions attached to it.</summary>
+        internal readonly List<BindingExpression> Bindings = new List<BindingExpression>();
+
         public event RoutedEventHandler Loaded;
-        internal void OnLoaded() { if (Loaded != null) Loaded(this, new RoutedEventArgs { OriginalSource = this }); }
+        internal void OnLoaded() { ForTree(this, e => { if (e.Loaded != null) e.Loaded(e, new RoutedEventArgs { OriginalSource = e }); }); }
+
+        /// <summary>Runs the action on this element and on each element below it, parents first.</summary>
+        internal static void ForTree(FrameworkElement element, Action<FrameworkElement> action)
+        {
+            action(element);
+            for (int i = 0; i < Media.VisualTreeHelper.GetChildrenCount(element); i++)
+            {
+                FrameworkElement child = Media.VisualTreeHelper.GetChild(element, i) as FrameworkElement;
+                if (child != null) ForTree(child, action);
+            }
+        }
 
         internal Dictionary<string, object> NameScope;
 

@@ -1,10 +1,17 @@
-// Stand-in for Silverlight's keyboard and mouse event arguments. Plain: the runtime (a host or a
-// test) creates them with the key or position of the input.
+// Stand-in for Silverlight's keyboard, mouse and drop event arguments, and for the user's input:
+// UserInput raises on an element the events that the runtime raises when a user clicks, selects,
+// presses a key, moves the mouse, drags a slider's thumb or drops files. Keys and drops bubble up
+// to the element's parents, as Silverlight's routed events do.
 using System;
+using System.IO;
+using System.Windows.Controls;
+using System.Windows.Controls.Primitives;
 
 namespace System.Windows.Input
 {
     public enum Key { None, Enter, Escape, Left, Up, Right, Down }
+
+    public delegate void KeyEventHandler(object sender, KeyEventArgs e);
 
     public class KeyEventArgs : RoutedEventArgs
     {
@@ -13,15 +20,81 @@ namespace System.Windows.Input
         public bool Handled { get; set; }
     }
 
+    public delegate void MouseEventHandler(object sender, MouseEventArgs e);
     public delegate void MouseButtonEventHandler(object sender, MouseButtonEventArgs e);
 
-    public class MouseButtonEventArgs : RoutedEventArgs
+    public class MouseEventArgs : RoutedEventArgs
     {
         private readonly Point position;
-        public MouseButtonEventArgs(Point position) { this.position = position; }
-        public bool Handled { get; set; }
+        public MouseEventArgs(Point position) { this.position = position; }
 
         /// <summary>The position relative to the element that raised the event (nothing is laid out here).</summary>
         public Point GetPosition(UIElement relativeTo) { return position; }
+    }
+
+    public class MouseButtonEventArgs : MouseEventArgs
+    {
+        public MouseButtonEventArgs(Point position) : base(position) { }
+        public bool Handled { get; set; }
+    }
+}
+
+namespace System.Windows
+{
+    using System.Windows.Input;
+
+    public interface IDataObject
+    {
+        object GetData(string format);
+    }
+
+    public static class DataFormats
+    {
+        public const string FileDrop = "FileDrop";
+    }
+
+    public delegate void DragEventHandler(object sender, DragEventArgs e);
+
+    /// <summary>A drop of files from the desktop: the data answers FileDrop with the files.</summary>
+    public class DragEventArgs : RoutedEventArgs, IDataObject
+    {
+        private readonly FileInfo[] files;
+        public DragEventArgs(FileInfo[] files) { this.files = files; }
+        public IDataObject Data { get { return this; } }
+        public bool Handled { get; set; }
+        public object GetData(string format) { return format == DataFormats.FileDrop ? files : null; }
+    }
+
+    /// <summary>A user's input, raised on the elements as the runtime raises it.</summary>
+    public static class UserInput
+    {
+        public static void Click(ButtonBase button) { if (button.IsEnabled) button.OnClick(); }
+
+        public static void Select(ListBox listBox, object item) { listBox.SelectedItem = item; }
+
+        public static void PressKey(UIElement element, Key key)
+        {
+            KeyEventArgs e = new KeyEventArgs(key) { OriginalSource = element };
+            for (UIElement x = element; x != null && !e.Handled; x = (x as FrameworkElement)?.Parent as UIElement) x.OnKeyDown(e);
+        }
+
+        public static void Drop(UIElement element, params FileInfo[] files)
+        {
+            DragEventArgs e = new DragEventArgs(files) { OriginalSource = element };
+            for (UIElement x = element; x != null && !e.Handled; x = (x as FrameworkElement)?.Parent as UIElement) x.OnDrop(e);
+        }
+
+        public static void MouseEnter(UIElement element, Point at) { element.OnMouseEnter(new MouseEventArgs(at) { OriginalSource = element }); }
+        public static void MouseMove(UIElement element, Point at) { element.OnMouseMove(new MouseEventArgs(at) { OriginalSource = element }); }
+        public static void MouseLeave(UIElement element) { element.OnMouseLeave(new MouseEventArgs(new Point()) { OriginalSource = element }); }
+        public static void MouseLeftButtonDown(UIElement element, Point at) { element.OnMouseLeftButtonDown(new MouseButtonEventArgs(at) { OriginalSource = element }); }
+
+        /// <summary>Drags a slider's thumb: the drag starts, the slider's value becomes the one given, the drag ends.</summary>
+        public static void DragThumb(Thumb thumb, RangeBase slider, double value)
+        {
+            thumb.OnDragStarted();
+            slider.Value = value;
+            thumb.OnDragCompleted();
+        }
     }
 }

@@ -22,16 +22,23 @@ namespace System.Windows.Threading
             lock (queue) { queue.Enqueue(a); Monitor.PulseAll(queue); }
         }
 
-        /// <summary>Runs what is queued, and what that queues, until the queue has stayed empty for the given time.</summary>
-        internal void Run(TimeSpan idle)
+        /// <summary>
+        /// Runs what is queued, and what that queues, until the queue has stayed empty for the given idle
+        /// time, the condition holds or the time limit has passed; answers whether the condition holds.
+        /// </summary>
+        internal bool Run(TimeSpan idle, TimeSpan limit, Func<bool> until)
         {
             thread = Thread.CurrentThread;
+            DateTime end = DateTime.UtcNow + limit;
             while (true)
             {
+                if (until()) return true;
                 Action next;
                 lock (queue)
                 {
-                    if (queue.Count == 0 && !Monitor.Wait(queue, idle)) return;
+                    TimeSpan wait = end - DateTime.UtcNow;
+                    if (wait <= TimeSpan.Zero) return false;
+                    if (queue.Count == 0 && !Monitor.Wait(queue, wait < idle ? wait : idle)) return until();
                     if (queue.Count == 0) continue;
                     next = queue.Dequeue();
                 }

@@ -1,11 +1,18 @@
 // Stand-in for the IIS Smooth Streaming client's media element. A media element is a renderer: this
-// one decodes and shows nothing. Plain: a source opens it (Opening, then MediaOpened and Stopped on
-// the dispatcher), Play, Pause and Stop change its state, and each state change raises
-// CurrentStateChanged.
+// one decodes and shows nothing. Plain: a source opens it (Opening, then, on the dispatcher,
+// MediaOpened and Stopped) with the duration that the source declares: an ASF (.wmv) header's play
+// duration, or a Smooth Streaming manifest's Duration. A source that cannot be read raises
+// MediaFailed. Play, Pause and Stop change its state, and each state change raises
+// CurrentStateChanged; while it plays, its position follows the clock, and at the end it pauses
+// and raises MediaEnded.
 using System;
 using System.IO;
+using System.Linq;
+using System.Net;
+using System.Threading;
 using System.Windows;
 using System.Windows.Media;
+using System.Xml.Linq;
 
 namespace Microsoft.Web.Media.SmoothStreaming
 {
@@ -42,17 +49,41 @@ namespace Microsoft.Web.Media.SmoothStreaming
 
     public class SmoothStreamingMediaElement : FrameworkElement
     {
+        private static readonly Guid AsfHeader = new Guid("75B22630-668E-11CF-A6D9-00AA0062CE6C");
+        private static readonly Guid AsfFileProperties = new Guid("8CABDCA1-A947-11CF-8EE4-00C00C205365");
+
         public SmoothStreamingMediaElement() { Volume = 0.5; }
 
         public LicenseAcquirer LicenseAcquirer { get; set; }
         public double Volume { get; set; }
-        public TimeSpan Position { get; set; }
         public TimeSpan EndPosition { get; set; }
         public Duration NaturalDuration { get; set; }
         public int NaturalVideoWidth { get; set; }
         public int NaturalVideoHeight { get; set; }
         public Size RenderSize { get { return new Size(ActualWidth, ActualHeight); } }
         public bool CanPause { get { return CurrentState != SmoothStreamingMediaElementState.Closed; } }
+
+        private TimeSpan position;
+        private DateTime playedFrom;
+        private Timer endTimer;
+        private int opening;
+
+        /// <summary>The play position: while playing, it follows the clock up to the duration.</summary>
+        public TimeSpan Position
+        {
+            get
+            {
+                if (CurrentState != SmoothStreamingMediaElementState.Playing) return position;
+                TimeSpan now = position + (DateTime.UtcNow - playedFrom);
+                return NaturalDuration.HasTimeSpan && now > NaturalDuration.TimeSpan ? NaturalDuration.TimeSpan : now;
+            }
+            set
+            {
+                position = value < TimeSpan.Zero ? TimeSpan.Zero : NaturalDuration.HasTimeSpan && value > NaturalDuration.TimeSpan ? NaturalDuration.TimeSpan : value;
+                playedFrom = DateTime.UtcNow;
+                ScheduleEnd();
+            }
+        }
 
         private int currentState;
         public int CurrentState
@@ -61,13 +92,17 @@ namespace Microsoft.Web.Media.SmoothStreaming
             private set
             {
                 if (currentState == value) return;
+                if (currentState == SmoothStreamingMediaElementState.Playing) position = Position;
+                if (value == SmoothStreamingMediaElementState.Playing) playedFrom = DateTime.UtcNow;
                 currentState = value;
+                ScheduleEnd();
                 if (CurrentStateChanged != null) CurrentStateChanged(this, new RoutedEventArgs { OriginalSource = this });
             }
         }
 
         public event RoutedEventHandler CurrentStateChanged;
         public event RoutedEventHandler MediaOpened;
+        public event RoutedEventHandler MediaEnded;
         public event EventHandler<ExceptionRoutedEventArgs> MediaFailed;
         public event SizeChangedEventHandler SizeChanged;
         public event EventHandler<SmoothStreamingErrorEventArgs> SmoothStreamingErrorOccurred;
@@ -77,38 +112,118 @@ namespace Microsoft.Web.Media.SmoothStreaming
         public Uri Source
         {
             get { return source; }
-            set { source = value; Open(value != null); }
+            set { source = value; OpenUri(value); }
         }
 
         private Uri smoothStreamingSource;
         public Uri SmoothStreamingSource
         {
             get { return smoothStreamingSource; }
-            set { smoothStreamingSource = value; Open(value != null); }
+            set { smoothStreamingSource = value; OpenUri(value); }
         }
 
-        public void SetSource(Stream stream) { Open(stream != null); }
-
-        private void Open(bool hasSource)
+        /// <summary>Opens a local stream; what it declares is read on the dispatcher, as the runtime reads it after the call.</summary>
+        public void SetSource(Stream stream)
         {
-            Position = TimeSpan.Zero;
-            if (!hasSource) { CurrentState = SmoothStreamingMediaElementState.Closed; return; }
-            CurrentState = SmoothStreamingMediaElementState.Opening;
-            Dispatcher.BeginInvoke(() =>
+            int ticket = BeginOpen(stream != null);
+            if (stream != null) Dispatcher.BeginInvoke(() => Opened(ticket, () => ReadDuration(stream)));
+        }
+
+        private void OpenUri(Uri uri)
+        {
+            int ticket = BeginOpen(uri != null);
+            if (uri == null) return;
+            ThreadPool.QueueUserWorkItem(o =>
             {
-                if (CurrentState != SmoothStreamingMediaElementState.Opening) return;
-                CurrentState = SmoothStreamingMediaElementState.Stopped;
-                if (MediaOpened != null) MediaOpened(this, new RoutedEventArgs { OriginalSource = this });
+                byte[] data = null;
+                Exception error = null;
+                try { using (WebClient client = new WebClient()) { data = client.DownloadData(uri); } }
+                catch (Exception e) { error = e; }
+                Dispatcher.BeginInvoke(() =>
+                {
+                    if (error != null) { if (ticket == opening) Failed(new Exception("4001 AG_E_NETWORK_ERROR", error)); }
+                    else Opened(ticket, () => ReadDuration(new MemoryStream(data)));
+                });
             });
         }
 
-        public void Play() { if (CurrentState != SmoothStreamingMediaElementState.Closed) CurrentState = SmoothStreamingMediaElementState.Playing; }
+        private int BeginOpen(bool hasSource)
+        {
+            position = TimeSpan.Zero;
+            NaturalDuration = new Duration();
+            CurrentState = hasSource ? SmoothStreamingMediaElementState.Opening : SmoothStreamingMediaElementState.Closed;
+            return ++opening;
+        }
+
+        private void Opened(int ticket, Func<TimeSpan> read)
+        {
+            if (ticket != opening || CurrentState != SmoothStreamingMediaElementState.Opening) return;
+            try { NaturalDuration = new Duration(read()); }
+            catch (Exception e) { Failed(new Exception("3001 AG_E_INVALID_FILE_FORMAT", e)); return; }
+            CurrentState = SmoothStreamingMediaElementState.Stopped;
+            if (MediaOpened != null) MediaOpened(this, new RoutedEventArgs { OriginalSource = this });
+        }
+
+        private void Failed(Exception e)
+        {
+            CurrentState = SmoothStreamingMediaElementState.Closed;
+            if (MediaFailed != null) MediaFailed(this, new ExceptionRoutedEventArgs(e) { OriginalSource = this });
+        }
+
+        /// <summary>The duration that the source declares: a Smooth Streaming manifest's, or an ASF header's play duration less its preroll.</summary>
+        private TimeSpan ReadDuration(Stream stream)
+        {
+            long start = stream.Position;
+            BinaryReader reader = new BinaryReader(stream);
+            byte[] head = reader.ReadBytes(16);
+            if (head.Length == 16 && new Guid(head) == AsfHeader)
+            {
+                reader.ReadUInt64();
+                uint count = reader.ReadUInt32();
+                reader.ReadBytes(2);
+                for (uint i = 0; i < count; i++)
+                {
+                    Guid guid = new Guid(reader.ReadBytes(16));
+                    long size = (long)reader.ReadUInt64();
+                    byte[] data = reader.ReadBytes((int)size - 24);
+                    if (guid != AsfFileProperties) continue;
+                    stream.Position = start;
+                    return TimeSpan.FromTicks(BitConverter.ToInt64(data, 40)) - TimeSpan.FromMilliseconds(BitConverter.ToInt64(data, 56));
+                }
+                throw new InvalidDataException("ASF header without file properties");
+            }
+            stream.Position = start;
+            XElement manifest = XElement.Load(stream);
+            long scale = (long?)manifest.Attribute("TimeScale") ?? TimeSpan.TicksPerSecond;
+            var video = manifest.Elements("StreamIndex").Where(s => (string)s.Attribute("Type") == "video").SelectMany(s => s.Elements("QualityLevel")).FirstOrDefault();
+            if (video != null)
+            {
+                NaturalVideoWidth = (int?)video.Attribute("MaxWidth") ?? 0;
+                NaturalVideoHeight = (int?)video.Attribute("MaxHeight") ?? 0;
+            }
+            return TimeSpan.FromTicks((long)manifest.Attribute("Duration") * TimeSpan.TicksPerSecond / scale);
+        }
+
+        private void ScheduleEnd()
+        {
+            if (endTimer != null) { endTimer.Dispose(); endTimer = null; }
+            if (CurrentState != SmoothStreamingMediaElementState.Playing || !NaturalDuration.HasTimeSpan) return;
+            TimeSpan left = NaturalDuration.TimeSpan - Position;
+            endTimer = new Timer(o => Dispatcher.BeginInvoke(() =>
+            {
+                if (CurrentState != SmoothStreamingMediaElementState.Playing || Position < NaturalDuration.TimeSpan) return;
+                CurrentState = SmoothStreamingMediaElementState.Paused;
+                if (MediaEnded != null) MediaEnded(this, new RoutedEventArgs { OriginalSource = this });
+            }), null, Math.Max(0, (long)left.TotalMilliseconds) + 1, Timeout.Infinite);
+        }
+
+        public void Play() { if (CurrentState != SmoothStreamingMediaElementState.Closed && CurrentState != SmoothStreamingMediaElementState.Opening) CurrentState = SmoothStreamingMediaElementState.Playing; }
         public void Pause() { if (CurrentState == SmoothStreamingMediaElementState.Playing) CurrentState = SmoothStreamingMediaElementState.Paused; }
 
         public void Stop()
         {
             if (CurrentState == SmoothStreamingMediaElementState.Closed) return;
-            Position = TimeSpan.Zero;
+            position = TimeSpan.Zero;
             CurrentState = SmoothStreamingMediaElementState.Stopped;
         }
     }

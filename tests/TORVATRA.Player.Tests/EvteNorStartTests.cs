@@ -13,18 +13,9 @@ using Xunit;
 
 public class EvteNorStartTests
 {
-	static EvteNorStartTests()
-	{
-		System.Environment.SetEnvironmentVariable("SILVERLIGHT_SETTINGS", Path.Combine(Path.GetTempPath(), "torvatra-settings-" + Guid.NewGuid().ToString("N") + ".xml"));
-	}
-
 	static Player Start(bool outOfBrowser, Dictionary<string, string> initParams)
 	{
-		SilverlightRuntime.OutOfBrowser = outOfBrowser;
-		App app = new App();
-		SilverlightRuntime.Start(app, initParams);
-		SilverlightRuntime.DoEvents(TimeSpan.FromMilliseconds(100));
-		return Assert.IsType<Player>(app.RootVisual);
+		return PlayerRun.Start(outOfBrowser, initParams);
 	}
 
 	[Fact]

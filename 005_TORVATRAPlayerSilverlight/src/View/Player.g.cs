@@ -35,6 +35,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.TextBlock mediaopen_text;
         internal System.Windows.Controls.TextBlock communicating_text;
         internal TORVATRA.Player.Silverlight.View.PlayList PlayListWindow;
+        internal TORVATRA.Player.Silverlight.View.Welcome WelcomeWindow;
         internal TORVATRA.Player.Silverlight.View.Setting SettingWindow;
         internal System.Windows.Controls.Border TitleContener;
         internal System.Windows.Controls.Grid TitleGrid;
@@ -45,11 +46,14 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Border CtrContenerBox;
         internal System.Windows.Controls.Grid CtrContener;
         internal System.Windows.Controls.StackPanel ChapterContener;
+        internal System.Windows.Controls.Button AddChapterCtr;
+        internal System.Windows.Controls.Button RemoveChapterCtr;
         internal System.Windows.Controls.Grid SeekAddChapterArea;
         internal System.Windows.Controls.Grid SeekRemoveChapterArea;
         internal TORVATRA.Player.Silverlight.Control.SeekBarSlider SeekBar;
         internal System.Windows.Shapes.Rectangle Barline;
         internal System.Windows.Controls.Grid SeekTimerArea;
+        internal System.Windows.Controls.TextBlock SeekTimeText;
         internal System.Windows.Controls.Button PrevCtr;
         internal System.Windows.Controls.Button PrevLongSkipCtr;
         internal System.Windows.Controls.Button PrevShortSkipCtr;
@@ -57,6 +61,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Button NextShortSkipCtr;
         internal System.Windows.Controls.Button NextLongSkipCtr;
         internal System.Windows.Controls.Button NextCtr;
+        internal System.Windows.Controls.Button FileOpenBtn;
         internal System.Windows.Controls.TextBlock CurrentTimeElement;
         internal System.Windows.Controls.StackPanel PlayerSettingContener;
         internal TORVATRA.Player.Silverlight.Control.VolumeButton volumeButton;
@@ -101,6 +106,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.mediaopen_text = ((System.Windows.Controls.TextBlock)(this.FindName("mediaopen_text")));
             this.communicating_text = ((System.Windows.Controls.TextBlock)(this.FindName("communicating_text")));
             this.PlayListWindow = ((TORVATRA.Player.Silverlight.View.PlayList)(this.FindName("PlayListWindow")));
+            this.WelcomeWindow = ((TORVATRA.Player.Silverlight.View.Welcome)(this.FindName("WelcomeWindow")));
             this.SettingWindow = ((TORVATRA.Player.Silverlight.View.Setting)(this.FindName("SettingWindow")));
             this.TitleContener = ((System.Windows.Controls.Border)(this.FindName("TitleContener")));
             this.TitleGrid = ((System.Windows.Controls.Grid)(this.FindName("TitleGrid")));
@@ -111,11 +117,14 @@ namespace TORVATRA.Player.Silverlight.View
             this.CtrContenerBox = ((System.Windows.Controls.Border)(this.FindName("CtrContenerBox")));
             this.CtrContener = ((System.Windows.Controls.Grid)(this.FindName("CtrContener")));
             this.ChapterContener = ((System.Windows.Controls.StackPanel)(this.FindName("ChapterContener")));
+            this.AddChapterCtr = ((System.Windows.Controls.Button)(this.FindName("AddChapterCtr")));
+            this.RemoveChapterCtr = ((System.Windows.Controls.Button)(this.FindName("RemoveChapterCtr")));
             this.SeekAddChapterArea = ((System.Windows.Controls.Grid)(this.FindName("SeekAddChapterArea")));
             this.SeekRemoveChapterArea = ((System.Windows.Controls.Grid)(this.FindName("SeekRemoveChapterArea")));
             this.SeekBar = ((TORVATRA.Player.Silverlight.Control.SeekBarSlider)(this.FindName("SeekBar")));
             this.Barline = ((System.Windows.Shapes.Rectangle)(this.FindName("Barline")));
             this.SeekTimerArea = ((System.Windows.Controls.Grid)(this.FindName("SeekTimerArea")));
+            this.SeekTimeText = ((System.Windows.Controls.TextBlock)(this.FindName("SeekTimeText")));
             this.PrevCtr = ((System.Windows.Controls.Button)(this.FindName("PrevCtr")));
             this.PrevLongSkipCtr = ((System.Windows.Controls.Button)(this.FindName("PrevLongSkipCtr")));
             this.PrevShortSkipCtr = ((System.Windows.Controls.Button)(this.FindName("PrevShortSkipCtr")));
@@ -123,6 +132,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.NextShortSkipCtr = ((System.Windows.Controls.Button)(this.FindName("NextShortSkipCtr")));
             this.NextLongSkipCtr = ((System.Windows.Controls.Button)(this.FindName("NextLongSkipCtr")));
             this.NextCtr = ((System.Windows.Controls.Button)(this.FindName("NextCtr")));
+            this.FileOpenBtn = ((System.Windows.Controls.Button)(this.FindName("FileOpenBtn")));
             this.CurrentTimeElement = ((System.Windows.Controls.TextBlock)(this.FindName("CurrentTimeElement")));
             this.PlayerSettingContener = ((System.Windows.Controls.StackPanel)(this.FindName("PlayerSettingContener")));
             this.volumeButton = ((TORVATRA.Player.Silverlight.Control.VolumeButton)(this.FindName("volumeButton")));

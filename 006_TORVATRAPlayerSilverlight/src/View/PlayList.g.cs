@@ -29,6 +29,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Button AddChapterBtn;
         internal System.Windows.Controls.StackPanel ChapterON;
         internal System.Windows.Controls.ListBox chapterlist;
+        internal System.Windows.Controls.Button ChapterDeleteBtn;
 
         private bool _contentLoaded;
 
@@ -62,6 +63,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.AddChapterBtn = ((System.Windows.Controls.Button)(this.FindName("AddChapterBtn")));
             this.ChapterON = ((System.Windows.Controls.StackPanel)(this.FindName("ChapterON")));
             this.chapterlist = ((System.Windows.Controls.ListBox)(this.FindName("chapterlist")));
+            this.ChapterDeleteBtn = ((System.Windows.Controls.Button)(this.FindName("ChapterDeleteBtn")));
         }
     }
 }

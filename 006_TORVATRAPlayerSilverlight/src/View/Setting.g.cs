@@ -11,6 +11,8 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Shapes.Rectangle PlayListBgColor_01;
         internal System.Windows.Shapes.Rectangle PlayListBgColo_02;
         internal System.Windows.Controls.StackPanel Version;
+        internal System.Windows.Controls.TextBlock VersionText;
+        internal System.Windows.Controls.Primitives.ToggleButton PlayListSettingBtn;
 
         private bool _contentLoaded;
 
@@ -26,6 +28,8 @@ namespace TORVATRA.Player.Silverlight.View
             this.PlayListBgColor_01 = ((System.Windows.Shapes.Rectangle)(this.FindName("PlayListBgColor_01")));
             this.PlayListBgColo_02 = ((System.Windows.Shapes.Rectangle)(this.FindName("PlayListBgColo_02")));
             this.Version = ((System.Windows.Controls.StackPanel)(this.FindName("Version")));
+            this.VersionText = ((System.Windows.Controls.TextBlock)(this.FindName("VersionText")));
+            this.PlayListSettingBtn = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("PlayListSettingBtn")));
         }
     }
 }

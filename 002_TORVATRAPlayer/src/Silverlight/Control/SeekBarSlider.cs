@@ -12,6 +12,19 @@ namespace TORVATRA.Player.Silverlight.Control
 		/// <summary>つまみ</summary>
 		public Thumb m_horizontalThumb = new Thumb();
 
+		/// <summary>つまみのドラッグ開始・完了をシークバーのイベントとして伝えます。</summary>
+		public SeekBarSlider()
+		{
+			m_horizontalThumb.DragStarted += (s, e) => { if (DragStarted != null) DragStarted(this, e); };
+			m_horizontalThumb.DragCompleted += (s, e) => { if (DragCompleted != null) DragCompleted(this, e); };
+		}
+
+		/// <summary>つまみのドラッグ開始</summary>
+		public event DragStartedEventHandler DragStarted;
+
+		/// <summary>つまみのドラッグ完了</summary>
+		public event DragCompletedEventHandler DragCompleted;
+
 		/// <summary>シークバーに示すチャプター</summary>
 		public IChapterInfo ChapterInfo { get; set; }
 

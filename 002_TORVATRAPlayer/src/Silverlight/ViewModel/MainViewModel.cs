@@ -60,7 +60,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
         private SettingViewModel _settingViewModel;
 
         /// <summary>コントローラ</summary>
-        protected System.Windows.Controls.Control _control;
+        protected internal System.Windows.Controls.Control _control;
 
         #endregion フィールド
 

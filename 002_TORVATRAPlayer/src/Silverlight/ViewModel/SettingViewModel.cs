@@ -76,9 +76,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
 
         public void ClickPlayListSettingToggleButton(object sender)
         {
-            // Only a main view model whose runtime type is exactly MainLocalViewModel is acted on;
-            // a subclass of it would not match this name check.
-            if (_mainViewModel.GetType().Name == "MainLocalViewModel")
+            if (_mainViewModel is MainLocalViewModel)
             {
                 var vml = _mainViewModel as MainLocalViewModel;
                 // An indeterminate toggle state (null) leaves the setting and the playlist

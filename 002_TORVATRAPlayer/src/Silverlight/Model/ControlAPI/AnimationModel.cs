@@ -1,3 +1,4 @@
+using System.Windows.Media.Animation;
 using TORVATRA.Common;
 using TORVATRA.Error;
 using TORVATRA.Log;
@@ -47,8 +48,10 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		public void Start(int state)
 		{
 			log.Debug("アニメーション開始 state=" + state);
+			StoryboardOf(State).Stop();
 			State = state;
 			IsRunning = true;
+			StoryboardOf(state).Begin();
 			RaisePropertyChanged("State");
 			RaisePropertyChanged("IsRunning");
 		}
@@ -56,8 +59,21 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		/// <summary>アニメーションを止めます。</summary>
 		public void Stop()
 		{
+			StoryboardOf(State).Stop();
 			IsRunning = false;
 			RaisePropertyChanged("IsRunning");
+		}
+
+		/// <summary>状態に応じたビューのストーリーボード（通信中、オープン中、バッファ中、ライセンス取得中）</summary>
+		private Storyboard StoryboardOf(int state)
+		{
+			string name = state == Communicating ? "communicating_animation"
+				: state == SmoothStreamingMediaElementState.Opening ? "mediaopen_animation"
+				: state == SmoothStreamingMediaElementState.Buffering ? "buffering_animation"
+				: "licensing_animation";
+			object storyboard;
+			_mainViewModel._control.Resources.TryGetValue(name, out storyboard);
+			return storyboard as Storyboard ?? new Storyboard();
 		}
 	}
 }

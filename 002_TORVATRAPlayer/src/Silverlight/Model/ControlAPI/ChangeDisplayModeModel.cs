@@ -1,5 +1,6 @@
 using System.Windows;
 using System.Windows.Browser;
+using TORVATRA.Common;
 using TORVATRA.Error;
 using TORVATRA.Log;
 using TORVATRA.Player.SmoothStreaming;
@@ -21,7 +22,11 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		{
 			if (mainViewModel == null) { throw new ArgumentNullAssert("mainViewModel", 0, _errorType); }
 			_mainViewModel = mainViewModel;
+			ChangeDisplayModeCommand = new Command(ChangeDisplayMode);
 		}
+
+		/// <summary>全画面の切り替えコマンド（全画面ボタン）</summary>
+		public Command ChangeDisplayModeCommand { get; private set; }
 
 		/// <summary>フルスクリーンと通常表示を切り替えます。</summary>
 		public void ChangeDisplayMode(object sender = null)

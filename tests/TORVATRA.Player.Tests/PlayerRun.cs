@@ -1,0 +1,93 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Windows;
+using TORVATRA.Player.Silverlight.EvteNor;
+using TORVATRA.Player.Silverlight.Settings;
+using TORVATRA.Player.Silverlight.View;
+using TORVATRA.Player.Silverlight.ViewModel;
+using Xunit;
+
+/// <summary>Starts EvteNor as the runtime does and plays the user: its settings file, videos and the dispatcher.</summary>
+static class PlayerRun
+{
+	public static readonly string Settings = Path.Combine(Path.GetTempPath(), "torvatra-settings-" + Guid.NewGuid().ToString("N") + ".xml");
+
+	/// <summary>The local folders of EvteNor (MyVideos/EvteNor): its playlist and chapters.</summary>
+	public static readonly string Playlist = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyVideos), "EvteNor", "playlist");
+	public static readonly string Chapter = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyVideos), "EvteNor", "chapter");
+
+	static PlayerRun()
+	{
+		System.Environment.SetEnvironmentVariable("SILVERLIGHT_SETTINGS", Settings);
+		Directory.CreateDirectory(Playlist);
+		Directory.CreateDirectory(Chapter);
+	}
+
+	/// <summary>EvteNor's settings, kept in the file Settings.</summary>
+	public static EvteNorSettings Stored { get { return EvteNorSettings.getInstance(); } }
+
+	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null)
+	{
+		// The previous run's video stops, so that its clock no longer ticks on the dispatcher.
+		Player previous = Application.Current == null ? null : Application.Current.RootVisual as Player;
+		if (previous != null && previous.Main().MediaElement != null) previous.Main().Media.Stop();
+		SilverlightRuntime.OutOfBrowser = outOfBrowser;
+		App app = new App();
+		SilverlightRuntime.Start(app, initParams ?? new Dictionary<string, string>());
+		Player player = Assert.IsType<Player>(app.RootVisual);
+		Until(() => player.Main().MediaElement != null);   // the views' Loaded has run
+		Pump(100);
+		return player;
+	}
+
+	public static MainViewModel Main(this Player player) { return (MainViewModel)player.DataContext; }
+
+	public static T Find<T>(this FrameworkElement view, params string[] names)
+	{
+		object found = view;
+		foreach (string name in names) found = ((FrameworkElement)found).FindName(name);
+		return (T)found;
+	}
+
+	/// <summary>Runs the dispatcher until the condition holds; fails after ten seconds.</summary>
+	public static void Until(Func<bool> condition)
+	{
+		Assert.True(SilverlightRuntime.DoEventsUntil(condition, TimeSpan.FromSeconds(10)));
+	}
+
+	/// <summary>Does what the user does and gives the text of the message box that it brings.</summary>
+	public static string Message(Action user)
+	{
+		int shown = MessageBox.Shown.Count;
+		user();
+		Until(() => MessageBox.Shown.Count > shown);
+		return MessageBox.Shown[shown];
+	}
+
+	public static void Pump(int milliseconds)
+	{
+		SilverlightRuntime.DoEvents(TimeSpan.FromMilliseconds(milliseconds), TimeSpan.FromMilliseconds(milliseconds));
+	}
+
+	/// <summary>Writes a .wmv whose ASF header declares the given play duration (with a preroll of 3 s).</summary>
+	public static string Wmv(string folder, string name, double seconds)
+	{
+		byte[] properties = new byte[80];
+		Guid.NewGuid().ToByteArray().CopyTo(properties, 0);
+		BitConverter.GetBytes((long)((seconds + 3) * TimeSpan.TicksPerSecond)).CopyTo(properties, 40);
+		BitConverter.GetBytes(3000L).CopyTo(properties, 56);
+		string path = Path.Combine(folder, name);
+		using (BinaryWriter w = new BinaryWriter(File.Create(path)))
+		{
+			w.Write(new Guid("75B22630-668E-11CF-A6D9-00AA0062CE6C").ToByteArray());
+			w.Write((ulong)(30 + 24 + properties.Length));
+			w.Write(1u);
+			w.Write((short)0x0201);
+			w.Write(new Guid("8CABDCA1-A947-11CF-8EE4-00C00C205365").ToByteArray());
+			w.Write((ulong)(24 + properties.Length));
+			w.Write(properties);
+		}
+		return path;
+	}
+}
