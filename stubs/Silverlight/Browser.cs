@@ -39,8 +39,8 @@ namespace System.Windows.Browser
 
     public static class HttpUtility
     {
-        public static string UrlEncode(string s) { return Uri.EscapeDataString(s); }
-        public static string UrlDecode(string s) { return Uri.UnescapeDataString(s.Replace('+', ' ')); }
+        public static string UrlEncode(string s) { return s == null ? null : Uri.EscapeDataString(s); }
+        public static string UrlDecode(string s) { return s == null ? null : Uri.UnescapeDataString(s.Replace('+', ' ')); }
         public static string HtmlDecode(string s) { return System.Net.WebUtility.HtmlDecode(s); }
     }
 }

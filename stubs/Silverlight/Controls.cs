@@ -110,6 +110,28 @@ namespace System.Windows.Controls
     {
     }
 
+    /// <summary>A text box: the user's typing changes Text.</summary>
+    public class TextBox : Control
+    {
+        private string text = "";
+        public string Text
+        {
+            get { return text; }
+            set { if (text == value) return; text = value; OnValueChanged("Text"); }
+        }
+    }
+
+    /// <summary>A password box: the user's typing changes Password.</summary>
+    public class PasswordBox : Control
+    {
+        private string password = "";
+        public string Password
+        {
+            get { return password; }
+            set { if (password == value) return; password = value; OnValueChanged("Password"); }
+        }
+    }
+
     public class ItemsControl : Control
     {
         public ItemsControl() { Items = new List<object>(); }
@@ -206,12 +228,23 @@ namespace System.Windows.Controls
 
         public event EventHandler Closed;
 
-        public void Show() { IsOpen = true; }
+        /// <summary>The child windows open now, oldest first.</summary>
+        public static IList<ChildWindow> Open { get { lock (open) return open.ToList(); } }
+        private static readonly List<ChildWindow> open = new List<ChildWindow>();
+
+        /// <summary>Opens the window over the page; its elements' Loaded follows on the dispatcher.</summary>
+        public void Show()
+        {
+            IsOpen = true;
+            lock (open) open.Add(this);
+            Dispatcher.BeginInvoke(OnLoaded);
+        }
 
         public void Close()
         {
             if (!IsOpen) return;
             IsOpen = false;
+            lock (open) open.Remove(this);
             if (Closed != null) Closed(this, EventArgs.Empty);
         }
     }
@@ -237,7 +270,22 @@ namespace System.Windows.Controls.Primitives
     /// <summary>A button: a click raises Click and runs its Command when the command can run.</summary>
     public class ButtonBase : ContentControl
     {
-        public System.Windows.Input.ICommand Command { get; set; }
+        private System.Windows.Input.ICommand command;
+        /// <summary>The command that a click runs; the button is enabled while the command can run.</summary>
+        public System.Windows.Input.ICommand Command
+        {
+            get { return command; }
+            set
+            {
+                if (command != null) command.CanExecuteChanged -= CommandCanExecuteChanged;
+                command = value;
+                if (command != null) command.CanExecuteChanged += CommandCanExecuteChanged;
+                CommandCanExecuteChanged(this, EventArgs.Empty);
+            }
+        }
+
+        private void CommandCanExecuteChanged(object sender, EventArgs e) { IsEnabled = command == null || command.CanExecute(CommandParameter); }
+
         public object CommandParameter { get; set; }
         public event RoutedEventHandler Click;
 

@@ -65,7 +65,12 @@ namespace System.Windows.Media
         }
     }
 
-    /// <summary>Acquires a PlayReady licence: the runtime calls OnAcquireLicense with the challenge.</summary>
+    /// <summary>
+    /// Acquires a PlayReady licence: the runtime (a media element opening protected content) calls
+    /// OnAcquireLicense with the challenge, which carries ChallengeCustomData; the answer is the
+    /// licence response handed back, or the cancellation. A response grants a licence only when it
+    /// holds one (a License element); a licence server's fault grants none.
+    /// </summary>
     public class LicenseAcquirer
     {
         public Uri LicenseServerUriOverride { get; set; }
@@ -75,11 +80,35 @@ namespace System.Windows.Media
         public Stream LicenseResponse { get; private set; }
         public bool IsCancelled { get; private set; }
 
+        private Action<bool> done;
+
+        /// <summary>Asks for the licence; done is told whether one was granted.</summary>
+        public void Acquire(Uri licenseServerUri, Action<bool> done)
+        {
+            this.done = done;
+            string challenge = "<Challenge><LA><CustomData>" + System.Security.SecurityElement.Escape(ChallengeCustomData ?? "") + "</CustomData></LA></Challenge>";
+            try { OnAcquireLicense(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(challenge)), licenseServerUri); }
+            catch (Exception) { Done(false); }
+        }
+
+        private void Done(bool granted)
+        {
+            Action<bool> d = done;
+            done = null;
+            if (d != null) d(granted);
+        }
+
         protected virtual void OnAcquireLicense(Stream licenseChallenge, Uri licenseServerUri) { }
 
-        protected void SetLicenseResponse(Stream licenseResponse) { LicenseResponse = licenseResponse; }
+        protected void SetLicenseResponse(Stream licenseResponse)
+        {
+            LicenseResponse = licenseResponse;
+            string text = new StreamReader(licenseResponse).ReadToEnd();
+            licenseResponse.Position = 0;
+            Done(text.Contains("<License"));
+        }
 
-        public void CancelAsync() { IsCancelled = true; }
+        public void CancelAsync() { IsCancelled = true; Done(false); }
     }
 
     public class MediaLicense

@@ -143,7 +143,11 @@ namespace System.Windows
             else if (ns.StartsWith("clr-namespace:", StringComparison.Ordinal))
             {
                 string[] parts = ns.Substring("clr-namespace:".Length).Split(';');
-                if (parts.Length > 1 && parts[1].StartsWith("assembly=", StringComparison.Ordinal)) Assembly.Load(parts[1].Substring("assembly=".Length));
+                if (parts.Length > 1 && parts[1].StartsWith("assembly=", StringComparison.Ordinal))
+                {
+                    try { Assembly.Load(parts[1].Substring("assembly=".Length)); }
+                    catch (IOException) { }   // a namespace of Silverlight's own, which this stand-in holds
+                }
                 candidates = new[] { parts[0] + "." + name.LocalName };
             }
             else throw new NotSupportedException("XAML namespace " + ns);

@@ -9,6 +9,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Text;
 using System.Threading;
 using System.Windows;
 using System.Windows.Media;
@@ -141,10 +142,26 @@ namespace Microsoft.Web.Media.SmoothStreaming
                 catch (Exception e) { error = e; }
                 Dispatcher.BeginInvoke(() =>
                 {
-                    if (error != null) { if (ticket == opening) Failed(new Exception("4001 AG_E_NETWORK_ERROR", error)); }
+                    if (ticket != opening) return;
+                    if (error != null) Failed(new Exception("4001 AG_E_NETWORK_ERROR", error));
+                    else if (Encoding.UTF8.GetString(data).Contains("<Protection>")) AcquireLicense(ticket, () => ReadDuration(new MemoryStream(data)));
                     else Opened(ticket, () => ReadDuration(new MemoryStream(data)));
                 });
             });
+        }
+
+        /// <summary>Protected content opens once its licence acquirer has a licence; without one it fails.</summary>
+        private void AcquireLicense(int ticket, Func<TimeSpan> read)
+        {
+            CurrentState = SmoothStreamingMediaElementState.AcquiringLicense;
+            if (LicenseAcquirer == null) { Failed(new Exception("6001 AG_E_LICENSE_ACQUISITION_FAILED")); return; }
+            LicenseAcquirer.Acquire(null, granted => Dispatcher.BeginInvoke(() =>
+            {
+                if (ticket != opening) return;
+                if (!granted) { Failed(new Exception("6001 AG_E_LICENSE_ACQUISITION_FAILED")); return; }
+                CurrentState = SmoothStreamingMediaElementState.Opening;
+                Opened(ticket, read);
+            }));
         }
 
         private int BeginOpen(bool hasSource)

@@ -187,19 +187,25 @@ public class EvteNorJobTests : IDisposable
 		UserInput.Click(player.Find<Button>("AddChapterCtr"));
 		Assert.Equal("00:00:05\r\n00:00:12\r\n", File.ReadAllText(file));
 
+		UserInput.Click(player.Find<ToggleButton>("PlayPauseButton"));   // play on: the buttons follow the position as it plays
+		PlayerRun.Pump(100);
 		UserInput.Click(player.Find<Button>("PrevCtr"));
-		Assert.Equal(TimeSpan.FromSeconds(5), main.MediaElement.Position);
+		Assert.InRange(main.MediaElement.Position.TotalSeconds, 5, 5.5);
+		PlayerRun.Pump(100);
 		UserInput.Click(player.Find<Button>("NextCtr"));
-		Assert.Equal(TimeSpan.FromSeconds(12), main.MediaElement.Position);
+		Assert.InRange(main.MediaElement.Position.TotalSeconds, 12, 12.5);
+		PlayerRun.Pump(100);
 
 		UserInput.Click(player.Find<Button>("RemoveChapterCtr"));
 		Assert.Equal("00:00:05\r\n", File.ReadAllText(file));
 
 		ListBox chapters = player.Find<ListBox>("PlayListWindow", "chapterlist");
 		UserInput.Select(chapters, chapters.Items[0]);
-		Assert.Equal(TimeSpan.FromSeconds(5), main.MediaElement.Position);
+		Assert.InRange(main.MediaElement.Position.TotalSeconds, 5, 5.5);
+		PlayerRun.Pump(100);
 
-		((ChapterItem)chapters.Items[0]).IsDelete = true;
+		((ChapterItem)chapters.Items[0]).IsDelete = true;   // its check box in the list
+		PlayerRun.Pump(100);
 		UserInput.Click(player.Find<Button>("PlayListWindow", "ChapterDeleteBtn"));
 		Assert.Equal("", File.ReadAllText(file));
 		Assert.Empty(chapters.Items);

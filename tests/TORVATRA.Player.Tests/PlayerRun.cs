@@ -1,6 +1,8 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Net;
+using StoreServer;
 using System.Windows;
 using TORVATRA.Player.Silverlight.EvteNor;
 using TORVATRA.Player.Silverlight.Settings;
@@ -17,11 +19,23 @@ static class PlayerRun
 	public static readonly string Playlist = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyVideos), "EvteNor", "playlist");
 	public static readonly string Chapter = Path.Combine(System.Environment.GetFolderPath(System.Environment.SpecialFolder.MyVideos), "EvteNor", "chapter");
 
+	/// <summary>The store's stand-in on its example catalogue, and its address (the Category of a page in the browser).</summary>
+	public static readonly Store Store = new Store(Path.Combine(Root(), "stubs", "StoreServer", "data"));
+	public static readonly string StoreHost = "127.0.0.1:" + Store.Start(0);
+
 	static PlayerRun()
 	{
 		System.Environment.SetEnvironmentVariable("SILVERLIGHT_SETTINGS", Settings);
 		Directory.CreateDirectory(Playlist);
 		Directory.CreateDirectory(Chapter);
+		WebRequest.DefaultWebProxy = new WebProxy("http://" + StoreHost, true);   // as http_proxy does: every store host is the stand-in
+	}
+
+	static string Root()
+	{
+		string folder = AppDomain.CurrentDomain.BaseDirectory;
+		while (!File.Exists(Path.Combine(folder, "TORVATRA.sln"))) folder = Path.GetDirectoryName(folder.TrimEnd('/'));
+		return folder;
 	}
 
 	/// <summary>EvteNor's settings, kept in the file Settings.</summary>

@@ -34,6 +34,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.TextBlock buffering_text;
         internal System.Windows.Controls.TextBlock mediaopen_text;
         internal System.Windows.Controls.TextBlock communicating_text;
+        internal System.Windows.Controls.TextBlock LoginErrorText;
         internal TORVATRA.Player.Silverlight.View.PlayList PlayListWindow;
         internal TORVATRA.Player.Silverlight.View.Welcome WelcomeWindow;
         internal TORVATRA.Player.Silverlight.View.Setting SettingWindow;
@@ -41,6 +42,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Grid TitleGrid;
         internal System.Windows.Controls.StackPanel PlayerTitleContener;
         internal System.Windows.Controls.StackPanel PlayerInfoContener;
+        internal System.Windows.Controls.Button InformationBtn;
         internal System.Windows.Controls.Primitives.ToggleButton PlayListBtn;
         internal System.Windows.Controls.Primitives.ToggleButton SettingBtn;
         internal System.Windows.Controls.Border CtrContenerBox;
@@ -105,6 +107,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.buffering_text = ((System.Windows.Controls.TextBlock)(this.FindName("buffering_text")));
             this.mediaopen_text = ((System.Windows.Controls.TextBlock)(this.FindName("mediaopen_text")));
             this.communicating_text = ((System.Windows.Controls.TextBlock)(this.FindName("communicating_text")));
+            this.LoginErrorText = ((System.Windows.Controls.TextBlock)(this.FindName("LoginErrorText")));
             this.PlayListWindow = ((TORVATRA.Player.Silverlight.View.PlayList)(this.FindName("PlayListWindow")));
             this.WelcomeWindow = ((TORVATRA.Player.Silverlight.View.Welcome)(this.FindName("WelcomeWindow")));
             this.SettingWindow = ((TORVATRA.Player.Silverlight.View.Setting)(this.FindName("SettingWindow")));
@@ -112,6 +115,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.TitleGrid = ((System.Windows.Controls.Grid)(this.FindName("TitleGrid")));
             this.PlayerTitleContener = ((System.Windows.Controls.StackPanel)(this.FindName("PlayerTitleContener")));
             this.PlayerInfoContener = ((System.Windows.Controls.StackPanel)(this.FindName("PlayerInfoContener")));
+            this.InformationBtn = ((System.Windows.Controls.Button)(this.FindName("InformationBtn")));
             this.PlayListBtn = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("PlayListBtn")));
             this.SettingBtn = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("SettingBtn")));
             this.CtrContenerBox = ((System.Windows.Controls.Border)(this.FindName("CtrContenerBox")));

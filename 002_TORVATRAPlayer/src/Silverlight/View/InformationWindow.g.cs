@@ -6,6 +6,7 @@ namespace TORVATRA.Player.Silverlight.View
     {
         internal System.Windows.Controls.Grid LayoutRoot;
         internal System.Windows.Controls.StackPanel MainPanel;
+        internal System.Windows.Controls.Button OKButton;
 
         private bool _contentLoaded;
 
@@ -16,6 +17,7 @@ namespace TORVATRA.Player.Silverlight.View
             System.Windows.Application.LoadComponent(this, new System.Uri("/TORVATRA.Player.Silverlight;component/View/InformationWindow.xaml", System.UriKind.Relative));
             this.LayoutRoot = ((System.Windows.Controls.Grid)(this.FindName("LayoutRoot")));
             this.MainPanel = ((System.Windows.Controls.StackPanel)(this.FindName("MainPanel")));
+            this.OKButton = ((System.Windows.Controls.Button)(this.FindName("OKButton")));
         }
     }
 }
