@@ -30,18 +30,24 @@ namespace System.Windows.Threading
         {
             thread = Thread.CurrentThread;
             DateTime end = DateTime.UtcNow + limit;
+            DateTime idleSince = DateTime.UtcNow;
             while (true)
             {
                 if (until()) return true;
-                Action next;
+                if (DateTime.UtcNow >= end) return false;
+                Action next = null;
                 lock (queue)
                 {
-                    TimeSpan wait = end - DateTime.UtcNow;
-                    if (wait <= TimeSpan.Zero) return false;
-                    if (queue.Count == 0 && !Monitor.Wait(queue, wait < idle ? wait : idle)) return until();
-                    if (queue.Count == 0) continue;
-                    next = queue.Dequeue();
+                    // Short waits, so that a condition that another thread fulfils is seen soon.
+                    if (queue.Count == 0) Monitor.Wait(queue, TimeSpan.FromMilliseconds(10));
+                    if (queue.Count > 0) next = queue.Dequeue();
                 }
+                if (next == null)
+                {
+                    if (DateTime.UtcNow - idleSince >= idle) return until();
+                    continue;
+                }
+                idleSince = DateTime.UtcNow;
                 try { next(); }
                 catch (Exception e)
                 {

@@ -1,15 +1,15 @@
 // Stand-in for the IIS Smooth Streaming client's media element. A media element is a renderer: this
 // one decodes and shows nothing. Plain: a source opens it (Opening, then, on the dispatcher,
 // MediaOpened and Stopped) with the duration that the source declares: an ASF (.wmv) header's play
-// duration, or a Smooth Streaming manifest's Duration. A source that cannot be read raises
-// MediaFailed. Play, Pause and Stop change its state, and each state change raises
+// duration, or a Smooth Streaming manifest's Duration. Protected content (a manifest with
+// Protection, an ASF file with a content encryption object) first asks its LicenseAcquirer for a
+// licence and fails without one. A source that cannot be read raises MediaFailed. Play, Pause and Stop change its state, and each state change raises
 // CurrentStateChanged; while it plays, its position follows the clock, and at the end it pauses
 // and raises MediaEnded.
 using System;
 using System.IO;
 using System.Linq;
 using System.Net;
-using System.Text;
 using System.Threading;
 using System.Windows;
 using System.Windows.Media;
@@ -52,6 +52,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
     {
         private static readonly Guid AsfHeader = new Guid("75B22630-668E-11CF-A6D9-00AA0062CE6C");
         private static readonly Guid AsfFileProperties = new Guid("8CABDCA1-A947-11CF-8EE4-00C00C205365");
+        private static readonly Guid AsfContentEncryption = new Guid("298AE614-2622-4C17-B935-DAE07EE9289C");
 
         public SmoothStreamingMediaElement() { Volume = 0.5; }
 
@@ -127,7 +128,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
         public void SetSource(Stream stream)
         {
             int ticket = BeginOpen(stream != null);
-            if (stream != null) Dispatcher.BeginInvoke(() => Opened(ticket, () => ReadDuration(stream)));
+            if (stream != null) Dispatcher.BeginInvoke(() => Open(ticket, stream));
         }
 
         private void OpenUri(Uri uri)
@@ -144,10 +145,47 @@ namespace Microsoft.Web.Media.SmoothStreaming
                 {
                     if (ticket != opening) return;
                     if (error != null) Failed(new Exception("4001 AG_E_NETWORK_ERROR", error));
-                    else if (Encoding.UTF8.GetString(data).Contains("<Protection>")) AcquireLicense(ticket, () => ReadDuration(new MemoryStream(data)));
-                    else Opened(ticket, () => ReadDuration(new MemoryStream(data)));
+                    else Open(ticket, new MemoryStream(data));
                 });
             });
+        }
+
+        private void Open(int ticket, Stream stream)
+        {
+            if (ticket != opening) return;
+            bool isProtected;
+            try { isProtected = IsProtected(stream); }
+            catch (Exception e) { Failed(new Exception("3001 AG_E_INVALID_FILE_FORMAT", e)); return; }
+            if (isProtected) AcquireLicense(ticket, () => ReadDuration(stream));
+            else Opened(ticket, () => ReadDuration(stream));
+        }
+
+        /// <summary>Whether the content is protected: a manifest with Protection, or an ASF header with a content encryption object.</summary>
+        private static bool IsProtected(Stream stream)
+        {
+            long start = stream.Position;
+            try
+            {
+                BinaryReader reader = new BinaryReader(stream);
+                byte[] head = reader.ReadBytes(16);
+                if (head.Length < 16 || new Guid(head) != AsfHeader)
+                {
+                    stream.Position = start;
+                    return XElement.Load(stream).Element("Protection") != null;
+                }
+                reader.ReadUInt64();
+                uint count = reader.ReadUInt32();
+                reader.ReadBytes(2);
+                for (uint i = 0; i < count; i++)
+                {
+                    Guid guid = new Guid(reader.ReadBytes(16));
+                    long size = (long)reader.ReadUInt64();
+                    if (guid == AsfContentEncryption) return true;
+                    reader.ReadBytes((int)size - 24);
+                }
+                return false;
+            }
+            finally { stream.Position = start; }
         }
 
         /// <summary>Protected content opens once its licence acquirer has a licence; without one it fails.</summary>

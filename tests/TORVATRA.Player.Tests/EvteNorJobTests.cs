@@ -39,13 +39,9 @@ public class EvteNorJobTests : IDisposable
 
 	string Video(string name, double seconds) { return PlayerRun.Wmv(PlayerRun.Playlist, prefix + name + ".wmv", seconds); }
 
-	static bool Playing(MainViewModel main) { return main.MediaElement != null && main.MediaElement.IsPlaying; }
+	static bool Playing(MainViewModel main) { return PlayerRun.Playing(main); }
 
-	/// <summary>The named item is the selected one and its video is the one playing.</summary>
-	static bool Plays(MainViewModel main, string name)
-	{
-		return main.SelectedPlaylistItem != null && main.SelectedPlaylistItem.Name == name && Playing(main) && main.MediaElement.PlayInfo == main.SelectedPlaylistItem.PlayInfo;
-	}
+	static bool Plays(MainViewModel main, string name) { return PlayerRun.Plays(main, name); }
 
 	static IPlaylistItem Item(ListBox list, string name) { return list.Items.Cast<IPlaylistItem>().Single(i => i.Name.EndsWith(name)); }
 

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Net;
 using StoreServer;
 using System.Windows;
@@ -41,13 +42,16 @@ static class PlayerRun
 	/// <summary>EvteNor's settings, kept in the file Settings.</summary>
 	public static EvteNorSettings Stored { get { return EvteNorSettings.getInstance(); } }
 
-	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null)
+	/// <summary>Starts EvteNor; beforeStartup runs once the App is made, before the runtime raises Startup.</summary>
+	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null, Action beforeStartup = null)
 	{
 		// The previous run's video stops, so that its clock no longer ticks on the dispatcher.
 		Player previous = Application.Current == null ? null : Application.Current.RootVisual as Player;
 		if (previous != null && previous.Main().MediaElement != null) previous.Main().Media.Stop();
+		foreach (System.Windows.Controls.ChildWindow window in System.Windows.Controls.ChildWindow.Open) window.Close();
 		SilverlightRuntime.OutOfBrowser = outOfBrowser;
 		App app = new App();
+		if (beforeStartup != null) beforeStartup();
 		SilverlightRuntime.Start(app, initParams ?? new Dictionary<string, string>());
 		Player player = Assert.IsType<Player>(app.RootVisual);
 		Until(() => player.Main().MediaElement != null);   // the views' Loaded has run
@@ -56,6 +60,14 @@ static class PlayerRun
 	}
 
 	public static MainViewModel Main(this Player player) { return (MainViewModel)player.DataContext; }
+
+	public static bool Playing(MainViewModel main) { return main.MediaElement != null && main.MediaElement.IsPlaying; }
+
+	/// <summary>The named item is the selected one and its video is the one playing.</summary>
+	public static bool Plays(MainViewModel main, string name)
+	{
+		return main.SelectedPlaylistItem != null && main.SelectedPlaylistItem.Name == name && Playing(main) && main.MediaElement.PlayInfo == main.SelectedPlaylistItem.PlayInfo;
+	}
 
 	public static T Find<T>(this FrameworkElement view, params string[] names)
 	{
@@ -84,9 +96,15 @@ static class PlayerRun
 		SilverlightRuntime.DoEvents(TimeSpan.FromMilliseconds(milliseconds), TimeSpan.FromMilliseconds(milliseconds));
 	}
 
-	/// <summary>Writes a .wmv whose ASF header declares the given play duration (with a preroll of 3 s).</summary>
-	public static string Wmv(string folder, string name, double seconds)
+	/// <summary>Writes a .wmv whose ASF header declares the given play duration (with a preroll of 3 s), encrypted for the content ID when one is given.</summary>
+	public static string Wmv(string folder, string name, double seconds, string cid = null)
 	{
+		byte[] encryption = new byte[0];
+		if (cid != null)
+		{
+			byte[] header = System.Text.Encoding.Unicode.GetBytes("<WRMHEADER><DATA><CID>" + cid + "</CID></DATA></WRMHEADER>");
+			encryption = BitConverter.GetBytes(header.Length).Concat(header).ToArray();
+		}
 		byte[] properties = new byte[80];
 		Guid.NewGuid().ToByteArray().CopyTo(properties, 0);
 		BitConverter.GetBytes((long)((seconds + 3) * TimeSpan.TicksPerSecond)).CopyTo(properties, 40);
@@ -95,12 +113,18 @@ static class PlayerRun
 		using (BinaryWriter w = new BinaryWriter(File.Create(path)))
 		{
 			w.Write(new Guid("75B22630-668E-11CF-A6D9-00AA0062CE6C").ToByteArray());
-			w.Write((ulong)(30 + 24 + properties.Length));
-			w.Write(1u);
+			w.Write((ulong)(30 + 24 + properties.Length + (cid == null ? 0 : 24 + encryption.Length)));
+			w.Write(cid == null ? 1u : 2u);
 			w.Write((short)0x0201);
 			w.Write(new Guid("8CABDCA1-A947-11CF-8EE4-00C00C205365").ToByteArray());
 			w.Write((ulong)(24 + properties.Length));
 			w.Write(properties);
+			if (cid != null)
+			{
+				w.Write(new Guid("298AE614-2622-4C17-B935-DAE07EE9289C").ToByteArray());
+				w.Write((ulong)(24 + encryption.Length));
+				w.Write(encryption);
+			}
 		}
 		return path;
 	}
