@@ -153,31 +153,12 @@ namespace System.Windows.Controls
     {
     }
 
-    /// <summary>A list whose selected item and index follow each other; a change raises SelectionChanged.</summary>
-    public class ListBox : ItemsControl
+    public class ListBox : Primitives.Selector
     {
-        private object selectedItem;
-        public object SelectedItem
-        {
-            get { return selectedItem; }
-            set
-            {
-                int index = value == null ? -1 : Items.IndexOf(value);
-                if (index < 0) value = null;
-                if (Equals(selectedItem, value)) return;
-                selectedItem = value;
-                OnValueChanged("SelectedItem");
-                if (SelectionChanged != null) SelectionChanged(this, new SelectionChangedEventArgs { OriginalSource = this });
-            }
-        }
+    }
 
-        public int SelectedIndex
-        {
-            get { return selectedItem == null ? -1 : Items.IndexOf(selectedItem); }
-            set { SelectedItem = value >= 0 && value < Items.Count ? Items[value] : null; }
-        }
-
-        public event SelectionChangedEventHandler SelectionChanged;
+    public class ComboBox : Primitives.Selector
+    {
     }
 
     public class ScrollViewer : ContentControl
@@ -267,6 +248,33 @@ namespace System.Windows.Controls
 
 namespace System.Windows.Controls.Primitives
 {
+    /// <summary>A list whose selected item and index follow each other; a change raises SelectionChanged.</summary>
+    public class Selector : ItemsControl
+    {
+        private object selectedItem;
+        public object SelectedItem
+        {
+            get { return selectedItem; }
+            set
+            {
+                int index = value == null ? -1 : Items.IndexOf(value);
+                if (index < 0) value = null;
+                if (Equals(selectedItem, value)) return;
+                selectedItem = value;
+                OnValueChanged("SelectedItem");
+                if (SelectionChanged != null) SelectionChanged(this, new SelectionChangedEventArgs { OriginalSource = this });
+            }
+        }
+
+        public int SelectedIndex
+        {
+            get { return selectedItem == null ? -1 : Items.IndexOf(selectedItem); }
+            set { SelectedItem = value >= 0 && value < Items.Count ? Items[value] : null; }
+        }
+
+        public event SelectionChangedEventHandler SelectionChanged;
+    }
+
     /// <summary>A button: a click raises Click and runs its Command when the command can run.</summary>
     public class ButtonBase : ContentControl
     {

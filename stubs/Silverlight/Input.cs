@@ -70,7 +70,7 @@ namespace System.Windows
     {
         public static void Click(ButtonBase button) { if (button.IsEnabled) button.OnClick(); }
 
-        public static void Select(ListBox listBox, object item) { listBox.SelectedItem = item; }
+        public static void Select(Selector list, object item) { list.SelectedItem = item; }
 
         public static void PressKey(UIElement element, Key key)
         {

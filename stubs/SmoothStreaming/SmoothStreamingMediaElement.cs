@@ -5,7 +5,7 @@
 // Protection, an ASF file with a content encryption object) first asks its LicenseAcquirer for a
 // licence and fails without one. A source that cannot be read raises MediaFailed. Play, Pause and Stop change its state, and each state change raises
 // CurrentStateChanged; while it plays, its position follows the clock, and at the end it pauses
-// and raises MediaEnded.
+// and raises MediaEnded. A manifest's best video track is the one it plays (PlaybackTrackChanged).
 using System;
 using System.IO;
 using System.Linq;
@@ -69,6 +69,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
         private DateTime playedFrom;
         private Timer endTimer;
         private int opening;
+        private TrackInfo track;
 
         /// <summary>The play position: while playing, it follows the clock up to the duration.</summary>
         public TimeSpan Position
@@ -206,6 +207,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
         {
             position = TimeSpan.Zero;
             NaturalDuration = new Duration();
+            track = null;
             CurrentState = hasSource ? SmoothStreamingMediaElementState.Opening : SmoothStreamingMediaElementState.Closed;
             return ++opening;
         }
@@ -217,6 +219,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
             catch (Exception e) { Failed(new Exception("3001 AG_E_INVALID_FILE_FORMAT", e)); return; }
             CurrentState = SmoothStreamingMediaElementState.Stopped;
             if (MediaOpened != null) MediaOpened(this, new RoutedEventArgs { OriginalSource = this });
+            if (track != null && PlaybackTrackChanged != null) PlaybackTrackChanged(this, new TrackChangedEventArgs(track));
         }
 
         private void Failed(Exception e)
@@ -250,11 +253,14 @@ namespace Microsoft.Web.Media.SmoothStreaming
             stream.Position = start;
             XElement manifest = XElement.Load(stream);
             long scale = (long?)manifest.Attribute("TimeScale") ?? TimeSpan.TicksPerSecond;
-            var video = manifest.Elements("StreamIndex").Where(s => (string)s.Attribute("Type") == "video").SelectMany(s => s.Elements("QualityLevel")).FirstOrDefault();
+            // Smooth Streaming's choice here: the best video track that the manifest offers.
+            var video = manifest.Elements("StreamIndex").Where(s => (string)s.Attribute("Type") == "video").SelectMany(s => s.Elements("QualityLevel"))
+                .OrderByDescending(q => (ulong?)q.Attribute("Bitrate") ?? 0).FirstOrDefault();
             if (video != null)
             {
                 NaturalVideoWidth = (int?)video.Attribute("MaxWidth") ?? 0;
                 NaturalVideoHeight = (int?)video.Attribute("MaxHeight") ?? 0;
+                track = new TrackInfo { Bitrate = (ulong?)video.Attribute("Bitrate") ?? 0 };
             }
             return TimeSpan.FromTicks((long)manifest.Attribute("Duration") * TimeSpan.TicksPerSecond / scale);
         }

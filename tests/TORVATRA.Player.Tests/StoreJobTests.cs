@@ -105,6 +105,55 @@ public class StoreJobTests : IDisposable
 		Assert.Equal("p03", Requests("playlist").Last().Parameters["pid"]);
 	}
 
+	static string Url(int bitrate, string query = "")
+	{
+		return "<url bitrate=\"" + bitrate + "\">" + At("/manifests/trailer/Manifest" + query) + "</url>";
+	}
+
+	/// <summary>Starts a sample with these play addresses and gives the bitrate that the player chose.</summary>
+	static int Chosen(params string[] urls)
+	{
+		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "sample", "List", "<list><item><name>Clip</name>" + string.Concat(urls) + "</item></list>");
+		PlayerRun.Until(() => PlayerRun.Plays(main, "Clip"));
+		return ((StreamingPlayUri)main.PlayInfo.SelectPlayUri).Bitrate;
+	}
+
+	[Fact]
+	public void B4_TheBitrateIsChosenInItsOrderAChangeKeepsThePositionAndALiveStageShowsItsRate()
+	{
+		try
+		{
+			PlayerRun.Stored.LastSelectedBitrate = 1000;
+			Assert.Equal(800, Chosen(Url(0), Url(800, "?rate=800"), Url(1500)));
+			Assert.Equal(0, Chosen(Url(0), Url(800), Url(1500)));
+			PlayerRun.Stored.IsOverrideSmoothStreaming = false;
+			Assert.Equal(800, Chosen(Url(0), Url(800), Url(1500)));
+			PlayerRun.Stored.LastSelectedBitrate = 1500;
+			Assert.Equal(1500, Chosen(Url(800), Url(1500)));
+			PlayerRun.Stored.LastSelectedBitrate = 500;
+			Assert.Equal(1500, Chosen(Url(800), Url(1500)));
+
+			MainBrowserViewModel main = (MainBrowserViewModel)((Player)Application.Current.RootVisual).Main();
+			ComboBox bitrates = ((Player)Application.Current.RootVisual).Find<ComboBox>("BitrateComboBox");
+			Assert.Equal(new[] { 1500, 800 }, bitrates.Items.Cast<StreamingPlayUri>().Select(u => u.Bitrate));
+			main.MediaElement.Position = TimeSpan.FromSeconds(20);
+			UserInput.Select(bitrates, bitrates.Items[1]);
+			PlayerRun.Until(() => PlayerRun.Plays(main, "Clip") && main.MediaElement.Position >= TimeSpan.FromSeconds(20));
+			Assert.Equal(800, ((StreamingPlayUri)main.MediaElement.PlayInfo.SelectPlayUri).Bitrate);
+			Assert.Equal(800, PlayerRun.Stored.LastSelectedBitrate);
+
+			MainBrowserViewModel live = StartPage("Action", "livelod",
+				"List", "<list><item><index>0</index><name>Live</name><pid>live01</pid><shop>lod</shop><category>general</category><stage>1</stage></item></list>");
+			Player view = (Player)Application.Current.RootVisual;
+			PlayerRun.Until(() => view.Find<TextBlock>("BitrateText").Text == "1500/1500kbps");
+		}
+		finally
+		{
+			PlayerRun.Stored.IsOverrideSmoothStreaming = true;
+			PlayerRun.Stored.LastSelectedBitrate = 1000;
+		}
+	}
+
 	[Fact]
 	public void B5_ALiveStageGetsEveryCameraAndPlaysTheFirst()
 	{

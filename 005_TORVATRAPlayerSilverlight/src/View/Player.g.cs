@@ -66,6 +66,8 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Button FileOpenBtn;
         internal System.Windows.Controls.TextBlock CurrentTimeElement;
         internal System.Windows.Controls.StackPanel PlayerSettingContener;
+        internal System.Windows.Controls.TextBlock BitrateText;
+        internal System.Windows.Controls.ComboBox BitrateComboBox;
         internal TORVATRA.Player.Silverlight.Control.VolumeButton volumeButton;
         internal System.Windows.Controls.Primitives.ToggleButton fullScreenToggle;
         internal System.Windows.Controls.ToolTip fullScreenToggleToolTip;
@@ -139,6 +141,8 @@ namespace TORVATRA.Player.Silverlight.View
             this.FileOpenBtn = ((System.Windows.Controls.Button)(this.FindName("FileOpenBtn")));
             this.CurrentTimeElement = ((System.Windows.Controls.TextBlock)(this.FindName("CurrentTimeElement")));
             this.PlayerSettingContener = ((System.Windows.Controls.StackPanel)(this.FindName("PlayerSettingContener")));
+            this.BitrateText = ((System.Windows.Controls.TextBlock)(this.FindName("BitrateText")));
+            this.BitrateComboBox = ((System.Windows.Controls.ComboBox)(this.FindName("BitrateComboBox")));
             this.volumeButton = ((TORVATRA.Player.Silverlight.Control.VolumeButton)(this.FindName("volumeButton")));
             this.fullScreenToggle = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("fullScreenToggle")));
             this.fullScreenToggleToolTip = ((System.Windows.Controls.ToolTip)(this.FindName("fullScreenToggleToolTip")));
