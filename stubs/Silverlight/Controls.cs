@@ -262,6 +262,7 @@ namespace System.Windows.Controls.Primitives
                 if (Equals(selectedItem, value)) return;
                 selectedItem = value;
                 OnValueChanged("SelectedItem");
+                OnValueChanged("SelectedValue");
                 if (SelectionChanged != null) SelectionChanged(this, new SelectionChangedEventArgs { OriginalSource = this });
             }
         }
@@ -270,6 +271,22 @@ namespace System.Windows.Controls.Primitives
         {
             get { return selectedItem == null ? -1 : Items.IndexOf(selectedItem); }
             set { SelectedItem = value >= 0 && value < Items.Count ? Items[value] : null; }
+        }
+
+        /// <summary>The property of an item that SelectedValue gives.</summary>
+        public string SelectedValuePath { get; set; }
+
+        /// <summary>The selected item's SelectedValuePath property; setting it selects the item that has that value.</summary>
+        public object SelectedValue
+        {
+            get { return ValueOf(selectedItem); }
+            set { SelectedItem = Items.FirstOrDefault(i => Equals(ValueOf(i), value)); }
+        }
+
+        private object ValueOf(object item)
+        {
+            if (item == null || string.IsNullOrEmpty(SelectedValuePath)) return item;
+            return item.GetType().GetProperty(SelectedValuePath).GetValue(item, null);
         }
 
         public event SelectionChangedEventHandler SelectionChanged;

@@ -5,6 +5,7 @@ using System.Linq;
 using System.Net;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Controls.Primitives;
 using StoreServer;
 using TORVATRA.Player.AdvancedSystemFormat;
 using TORVATRA.Player.Data;
@@ -30,9 +31,11 @@ public class StoreJobTests : IDisposable
 
 	public void Dispose()
 	{
+		PlayerRun.Stored.SelectedCaptionLanguage = null;
 		Directory.Delete(elsewhere, true);
 		PlayerRun.Stored.LicenseInfo = null;
 		PlayerRun.Stored.LicenseUid = null;
+		PlayerRun.Stored.LicenseKey = null;
 	}
 
 	static string Host { get { return PlayerRun.StoreHost; } }
@@ -186,9 +189,38 @@ public class StoreJobTests : IDisposable
 	}
 
 	[Fact]
+	public void T7_APurchasedStreamGetsItsSubtitlesAndTheLanguageListAndADownloadAsksForItsUser()
+	{
+		PlayerRun.Store.Purchase("p01");
+		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video"));
+		Player player = (Player)Application.Current.RootVisual;
+
+		PlayerRun.Until(() => player.Find<UIElement>("CaptionListBtn").Visibility == Visibility.Visible);
+		Received types = Requests("subtitlestype").Last();
+		Assert.Equal(new[] { "c01", "p01", "1" }, new[] { types.Parameters["cid"], types.Parameters["pid"], types.Parameters["part"] });
+		PlayerRun.Until(() => main.CaptionsPresenter.IsSelectableLanguage("en") && main.CaptionsPresenter.IsSelectableLanguage("ja"));
+		ListBox languages = player.Find<ListBox>("CaptionLanguageList");
+		Assert.Equal(new[] { "ja", "en", main.MessageResource.getUILangageCode(0) }, languages.Items.Cast<CaptionListItem>().Select(l => l.Code));
+
+		Assert.Equal("en", languages.SelectedValue);   // the default language, while none was chosen
+		UserInput.Click(player.Find<ToggleButton>("CaptionListBtn"));
+		UserInput.Select(languages, languages.Items.Cast<CaptionListItem>().Single(l => l.Code == "ja"));
+		Assert.Equal("ja", PlayerRun.Stored.SelectedCaptionLanguage);
+		Assert.False(player.Find<ToggleButton>("CaptionListBtn").IsChecked);
+
+		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "downloaded.wmv", 30, "c01");
+		Player local = PlayerRun.Start(true);
+		UserInput.Click(local.Find<Button>("FileOpenBtn"));
+		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
+		Received download = Requests("subtitlestype").Last();
+		Assert.Equal("c01", download.Parameters["cid"]);
+		Assert.Equal(40, download.Parameters["hash"].Length);
+	}
+
+	[Fact]
 	public void L8_T8_AProtectedVideoAsksToSignInAndTheStoreRefusesTheLogin()
 	{
-		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "bought.wmv", 30, "c01");
+		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "bought.wmv", 30, "c02");
 		Player player = PlayerRun.Start(true);
 		MainViewModel main = player.Main();
 
@@ -210,6 +242,13 @@ public class StoreJobTests : IDisposable
 		Received signIn = Requests("dl").Last();
 		Assert.Equal(new[] { "user@example.test", "secret" }, new[] { signIn.Parameters["id"], signIn.Parameters["pass"] });
 		Assert.Null(PlayerRun.Stored.LicenseInfo);
+
+		PlayerRun.Stored.LicenseKey = "k-1";   // the key that an earlier sign-in stored
+		Player keyed = PlayerRun.Start(true);
+		string byKey = PlayerRun.Message(() => UserInput.Click(keyed.Find<Button>("FileOpenBtn")));
+		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, byKey);
+		Assert.Equal("k-1", Requests("dl").Last().Parameters["license_key"]);
+		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 	}
 
 	[Fact]
@@ -247,6 +286,47 @@ public class StoreJobTests : IDisposable
 			WebServerSettings.getInstance().WebAPIHost = host;
 			updating.Stop();
 			PlayerRun.Stored.LocalPlayerInfo = null;
+		}
+	}
+
+	/// <summary>The library's caller: a web login window that tells when the pages are done.</summary>
+	class ShopLogin : WebLoginViewModel
+	{
+		public bool Completed;
+		public ShopLogin(MainViewModel main, ChildWindow window, WebInitParam pages) : base(main, window, pages) { }
+		protected override void LoginComplatedExecute() { Completed = true; }
+	}
+
+	[Fact]
+	public void W1_TheWebLoginGoesOverThePpvAndShopPagesUntilEachSuccessAddress()
+	{
+		string file = PlayerRun.Wmv(elsewhere, "downloaded.wmv", 30, "c01");
+		MainViewModel main = PlayerRun.Start(true).Main();
+		string reply;
+		using (WebClient client = new WebClient())
+		{
+			client.Headers[HttpRequestHeader.ContentType] = "application/x-www-form-urlencoded";
+			reply = client.UploadString(At("/service/-/silverlight_torvatra/initdlparam/"), "content_id=c01");
+		}
+		using (ASFFileStream asf = new ASFFileStream(file))
+		{
+			ChildWindow window = new ChildWindow();
+			WebBrowser browser = new WebBrowser();
+			ShopLogin login = new ShopLogin(main, window, new WebInitParam(reply, asf));
+			window.Show();
+			login.LoadedCommand.Execute(browser);
+
+			PlayerRun.Until(() => browser.Source != null);
+			Assert.Equal(new Uri(At("/ppv/p01")), browser.Source);
+			browser.Source = new Uri(At("/ppv/p01/help"));   // another page: not a success address
+			PlayerRun.Pump(100);
+			Assert.Equal(2, login.LoginUri.Count);
+			browser.Source = new Uri(At("/ppv/p01/done"));   // where the PPV page goes once paid
+			PlayerRun.Until(() => browser.Source == new Uri(At("/shop/p01")));
+			Assert.True(window.IsOpen);
+			browser.Source = new Uri(At("/shop/p01/done"));
+			PlayerRun.Until(() => login.Completed);
+			Assert.False(window.IsOpen);
 		}
 	}
 

@@ -29,6 +29,8 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.Grid all;
         internal System.Windows.Shapes.Rectangle background;
         internal Microsoft.Web.Media.SmoothStreaming.SmoothStreamingMediaElement mediaElement;
+        internal Microsoft.SilverlightMediaFramework.Core.Accessibility.Controls.CaptionsPresenter captionsPresenter;
+        internal System.Windows.Controls.ListBox CaptionLanguageList;
         internal System.Windows.Controls.Label focus_label;
         internal System.Windows.Controls.TextBlock licensing_text;
         internal System.Windows.Controls.TextBlock buffering_text;
@@ -68,6 +70,7 @@ namespace TORVATRA.Player.Silverlight.View
         internal System.Windows.Controls.StackPanel PlayerSettingContener;
         internal System.Windows.Controls.TextBlock BitrateText;
         internal System.Windows.Controls.ComboBox BitrateComboBox;
+        internal System.Windows.Controls.Primitives.ToggleButton CaptionListBtn;
         internal TORVATRA.Player.Silverlight.Control.VolumeButton volumeButton;
         internal System.Windows.Controls.Primitives.ToggleButton fullScreenToggle;
         internal System.Windows.Controls.ToolTip fullScreenToggleToolTip;
@@ -104,6 +107,8 @@ namespace TORVATRA.Player.Silverlight.View
             this.all = ((System.Windows.Controls.Grid)(this.FindName("all")));
             this.background = ((System.Windows.Shapes.Rectangle)(this.FindName("background")));
             this.mediaElement = ((Microsoft.Web.Media.SmoothStreaming.SmoothStreamingMediaElement)(this.FindName("mediaElement")));
+            this.captionsPresenter = ((Microsoft.SilverlightMediaFramework.Core.Accessibility.Controls.CaptionsPresenter)(this.FindName("captionsPresenter")));
+            this.CaptionLanguageList = ((System.Windows.Controls.ListBox)(this.FindName("CaptionLanguageList")));
             this.focus_label = ((System.Windows.Controls.Label)(this.FindName("focus_label")));
             this.licensing_text = ((System.Windows.Controls.TextBlock)(this.FindName("licensing_text")));
             this.buffering_text = ((System.Windows.Controls.TextBlock)(this.FindName("buffering_text")));
@@ -143,6 +148,7 @@ namespace TORVATRA.Player.Silverlight.View
             this.PlayerSettingContener = ((System.Windows.Controls.StackPanel)(this.FindName("PlayerSettingContener")));
             this.BitrateText = ((System.Windows.Controls.TextBlock)(this.FindName("BitrateText")));
             this.BitrateComboBox = ((System.Windows.Controls.ComboBox)(this.FindName("BitrateComboBox")));
+            this.CaptionListBtn = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("CaptionListBtn")));
             this.volumeButton = ((TORVATRA.Player.Silverlight.Control.VolumeButton)(this.FindName("volumeButton")));
             this.fullScreenToggle = ((System.Windows.Controls.Primitives.ToggleButton)(this.FindName("fullScreenToggle")));
             this.fullScreenToggleToolTip = ((System.Windows.Controls.ToolTip)(this.FindName("fullScreenToggleToolTip")));
