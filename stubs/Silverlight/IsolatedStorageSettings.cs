@@ -48,7 +48,7 @@ namespace System.IO.IsolatedStorage
         public object this[string key]
         {
             get { return values[key]; }
-            set { values[key] = value; Save(); }
+            set { lock (values) { values[key] = value; Save(); } }
         }
 
         public bool Contains(string key) { return values.ContainsKey(key); }

@@ -241,6 +241,7 @@ public class StoreJobTests : IDisposable
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, refused);
 		Received signIn = Requests("dl").Last();
 		Assert.Equal(new[] { "user@example.test", "secret" }, new[] { signIn.Parameters["id"], signIn.Parameters["pass"] });
+		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any(w => w != login && w != again));   // asked again, the refused licence forgotten
 		Assert.Null(PlayerRun.Stored.LicenseInfo);
 
 		PlayerRun.Stored.LicenseKey = "k-1";   // the key that an earlier sign-in stored
