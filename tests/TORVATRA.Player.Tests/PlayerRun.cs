@@ -42,15 +42,15 @@ static class PlayerRun
 	/// <summary>EvteNor's settings, kept in the file Settings.</summary>
 	public static EvteNorSettings Stored { get { return EvteNorSettings.getInstance(); } }
 
-	/// <summary>Starts EvteNor; beforeStartup runs once the App is made, before the runtime raises Startup.</summary>
-	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null, Action beforeStartup = null)
+	/// <summary>Starts EvteNor (or the App that make makes); beforeStartup runs once the App is made, before the runtime raises Startup.</summary>
+	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null, Action beforeStartup = null, Func<Application> make = null)
 	{
 		// The previous run's video stops, so that its clock no longer ticks on the dispatcher.
 		Player previous = Application.Current == null ? null : Application.Current.RootVisual as Player;
 		if (previous != null && previous.Main().MediaElement != null) previous.Main().Media.Stop();
 		foreach (System.Windows.Controls.ChildWindow window in System.Windows.Controls.ChildWindow.Open) window.Close();
 		SilverlightRuntime.OutOfBrowser = outOfBrowser;
-		App app = new App();
+		Application app = make == null ? new App() : make();
 		if (beforeStartup != null) beforeStartup();
 		SilverlightRuntime.Start(app, initParams ?? new Dictionary<string, string>());
 		Player player = Assert.IsType<Player>(app.RootVisual);

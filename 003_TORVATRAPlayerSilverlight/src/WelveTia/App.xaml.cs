@@ -1,7 +1,6 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using System.Windows.Ink;
 using System.Windows.Media.Animation;
 using TORVATRA.Log;
 using TORVATRA.Player.Data;
@@ -10,7 +9,6 @@ using TORVATRA.Environment;
 using System.Windows.Controls.Primitives;
 using TORVATRA.Player.Silverlight.View;
 using TORVATRA.Error;
-using TORVATRA.Player.Api;
 using System.IO;
 using TORVATRA.Util;
 using System.Windows.Browser;

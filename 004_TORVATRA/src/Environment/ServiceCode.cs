@@ -11,6 +11,8 @@ namespace TORVATRA.Environment
             Silverlight5 = 5,
             WinStoreApp = 2,
             TORVATRA_Silverlight = 6,
+            SilveelightVideoPlayerApp = TORVATRA_Silverlight,
+            SlSingle = 7,
         }
 
         public enum Language : int
@@ -26,6 +28,9 @@ namespace TORVATRA.Environment
             Install = 2,
             Browser_SL = Browser,
             Local_SL = Install,
+            Player = Browser,
+            Local = Install,
+            Trial = 3,
         }
 
         public enum ServiceType : int
@@ -51,6 +56,7 @@ namespace TORVATRA.Environment
             IxviRelDotCom = 19,
             Dorrorel = 20,
             DMMBBTV = 21,
+            RenmeVo = Dorrorel,
         }
 
         static public void Initialize(
