@@ -51,7 +51,9 @@ namespace System.Windows.Controls
         {
             base.InsertItem(index, item);
             FrameworkElement e = item as FrameworkElement;
-            if (e != null) e.Parent = owner;
+            if (e == null) return;
+            e.Parent = owner;
+            if (owner.IsLoaded) owner.Dispatcher.BeginInvoke(e.OnLoaded);   // added to a shown tree: it loads too
         }
     }
 

@@ -200,7 +200,10 @@ namespace System.Windows
         internal readonly List<BindingExpression> Bindings = new List<BindingExpression>();
 
         public event RoutedEventHandler Loaded;
-        internal void OnLoaded() { ForTree(this, e => { if (e.Loaded != null) e.Loaded(e, new RoutedEventArgs { OriginalSource = e }); }); }
+        internal void OnLoaded() { ForTree(this, e => { e.IsLoaded = true; if (e.Loaded != null) e.Loaded(e, new RoutedEventArgs { OriginalSource = e }); }); }
+
+        /// <summary>Whether the element is in a tree that has been shown (its Loaded was raised).</summary>
+        internal bool IsLoaded { get; private set; }
 
         /// <summary>Runs the action on this element and on each element below it, parents first.</summary>
         internal static void ForTree(FrameworkElement element, Action<FrameworkElement> action)

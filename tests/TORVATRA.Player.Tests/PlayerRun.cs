@@ -45,21 +45,38 @@ static class PlayerRun
 	/// <summary>Starts EvteNor (or the App that make makes); beforeStartup runs once the App is made, before the runtime raises Startup.</summary>
 	public static Player Start(bool outOfBrowser, Dictionary<string, string> initParams = null, Action beforeStartup = null, Func<Application> make = null)
 	{
-		// The previous run's video stops, so that its clock no longer ticks on the dispatcher.
-		Player previous = Application.Current == null ? null : Application.Current.RootVisual as Player;
-		if (previous != null && previous.Main().MediaElement != null) previous.Main().Media.Stop();
-		foreach (System.Windows.Controls.ChildWindow window in System.Windows.Controls.ChildWindow.Open) window.Close();
-		SilverlightRuntime.OutOfBrowser = outOfBrowser;
-		Application app = make == null ? new App() : make();
-		if (beforeStartup != null) beforeStartup();
-		SilverlightRuntime.Start(app, initParams ?? new Dictionary<string, string>());
+		Application app = Launch(outOfBrowser, initParams, beforeStartup, make);
 		Player player = Assert.IsType<Player>(app.RootVisual);
 		Until(() => player.Main().MediaElement != null);   // the views' Loaded has run
 		Pump(100);
 		return player;
 	}
 
+	/// <summary>Makes the App and raises Startup as the runtime does, after the previous run's video has stopped.</summary>
+	public static Application Launch(bool outOfBrowser, Dictionary<string, string> initParams, Action beforeStartup, Func<Application> make)
+	{
+		// The previous run's video stops, so that its clock no longer ticks on the dispatcher.
+		MainViewModel previous = Application.Current == null ? null : MainOf(Application.Current.RootVisual);
+		if (previous != null && previous.MediaElement != null) previous.Media.Stop();
+		foreach (System.Windows.Controls.ChildWindow window in System.Windows.Controls.ChildWindow.Open) window.Close();
+		SilverlightRuntime.OutOfBrowser = outOfBrowser;
+		Application app = make == null ? new App() : make();
+		if (beforeStartup != null) beforeStartup();
+		SilverlightRuntime.Start(app, initParams ?? new Dictionary<string, string>());
+		return app;
+	}
+
 	public static MainViewModel Main(this Player player) { return (MainViewModel)player.DataContext; }
+
+	/// <summary>The view model of the screen shown: the root's, or (RenmeVo's Main) that of the view it holds.</summary>
+	public static MainViewModel MainOf(UIElement root)
+	{
+		FrameworkElement element = root as FrameworkElement;
+		if (element == null) return null;
+		if (element.DataContext is MainViewModel) return (MainViewModel)element.DataContext;
+		System.Windows.Controls.Panel layout = element.FindName("LayoutRoot") as System.Windows.Controls.Panel;
+		return layout == null ? null : layout.Children.OfType<FrameworkElement>().Select(c => c.DataContext).OfType<MainViewModel>().FirstOrDefault();
+	}
 
 	public static bool Playing(MainViewModel main) { return main.MediaElement != null && main.MediaElement.IsPlaying; }
 

@@ -57,6 +57,12 @@ namespace TORVATRA.Environment
             Dorrorel = 20,
             DMMBBTV = 21,
             RenmeVo = Dorrorel,
+            Player = TORVATRA,
+            PlayerForNifty = Nifty,
+            PlayerForTELMETIA = TELMETIA,
+            NetTVPlayer = NetTV,
+            PlayerForR18ch = R18COM,
+            Svod = 22,
         }
 
         static public void Initialize(

@@ -77,6 +77,9 @@ namespace TORVATRA.Error
         public static readonly MajorCode SLError = new MajorCode(21);
         public static readonly MajorCode UI = new MajorCode(22);
         public static readonly MajorCode ViewModel = new MajorCode(23);
+        public static readonly MajorCode Controler = CONTROL;
+        public static readonly MajorCode Settings = new MajorCode(24);
+        public static readonly MajorCode Game = new MajorCode(25);
 
         /// <summary>
         /// 基盤部のエラーであることを示す

@@ -98,6 +98,8 @@ namespace TORVATRA.Error
         public static readonly MinorCode ViewModel_MainLocalViewModel = new MinorCode(35);
         public static readonly MinorCode WelcomeViewModel = new MinorCode(36);
         public static readonly MinorCode ZZZEMPTY = new MinorCode(37);
+        public static readonly MinorCode DataBinding = new MinorCode(38);
+        public static readonly MinorCode ParamansControl = new MinorCode(39);
 
         /// <summary>
         /// Silverlightプレーヤーの各ViewModelで起きたエラーであることを示す

@@ -1,13 +1,11 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
-using System.Windows.Ink;
 using System.Windows.Media.Animation;
 using System.IO;
 using TORVATRA.File;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Data.WWW;
-using TORVATRA.Player.Silverlight.Message;
 using TORVATRA.Log;
 using TORVATRA.Player.Silverlight;
 using System.Reflection;

@@ -2,17 +2,10 @@ using Microsoft.Web.Media.SmoothStreaming;
 using System.Windows;
 using System.Windows.Browser;
 using System.Windows.Controls;
-using System.Windows.Ink;
 using System.Windows.Media.Animation;
 using TORVATRA.Player.Silverlight.RenmeVo.Settings;
-using TORVATRA.Player.Silverlight.RenmeVo.PlayData;
-using TORVATRA.Player.Silverlight.RenmeVo.Utils;
 using TORVATRA.Player.Silverlight.Control;
-using TORVATRA.Player.Silverlight.RenmeVo.UserControl;
-using TORVATRA.Player.Silverlight.PlayData;
 using System.Windows.Threading;
-using System.Windows.Automation.Peers;
-using System.Windows.Automation.Provider;
 using TORVATRA.Player.Silverlight.RenmeVo.ViewModel;
 
 namespace TORVATRA.Player.Silverlight.View

@@ -7,7 +7,6 @@ using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
 using System;
 using System.Windows;
-using TORVATRA.Player.Data.Publish;
 
 namespace TORVATRA.Player.Silverlight.RenmeVo.Settings
 {

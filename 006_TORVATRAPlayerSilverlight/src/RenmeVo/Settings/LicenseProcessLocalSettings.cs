@@ -9,7 +9,6 @@ using TORVATRA.Player.Silverlight.Model.WebAPI;
 using TORVATRA.Player.Silverlight.Setting;
 using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.ViewModel;
-using TORVATRA.Player.Data.Publish;
 using System;
 
 namespace TORVATRA.Player.Silverlight.RenmeVo.Settings

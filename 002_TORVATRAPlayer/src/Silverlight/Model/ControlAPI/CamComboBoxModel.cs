@@ -32,12 +32,27 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 			}
 		}
 
+		/// <summary>
+		/// 再生中のカメラ。別のカメラを選ぶと、そのカメラの再生情報で再生し直します。
+		/// </summary>
+		public LODLiveStageInfo SelectedCam
+		{
+			get { return _mainViewModel.PlayInfo as LODLiveStageInfo; }
+			set
+			{
+				if (value == null || value == SelectedCam || _mainViewModel.SelectedPlaylistItem == null) return;
+				_mainViewModel.SelectedPlaylistItem.PlayInfo = value;
+				_mainViewModel.PlayInfo = value;
+			}
+		}
+
 		/// <summary>カメラの一覧から候補を作り直します。</summary>
 		public void Renew()
 		{
 			CamItems = _mainViewModel.CamList.OfType<LODLiveStageInfo>().ToList();
 			RaisePropertyChanged("CamItems");
 			RaisePropertyChanged("DisplaySelectedName");
+			RaisePropertyChanged("SelectedCam");
 		}
 	}
 }

@@ -13,10 +13,8 @@ using TORVATRA.Player.Data;
 using System.Windows;
 using System.Net.Sockets;
 using TORVATRA.Player.Data.WWW;
-using System.Windows.Ink;
 using TORVATRA.Player.Model.WebAPI;
 using TORVATRA.File;
-using TORVATRA.Player.Silverlight.Message;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
 using TORVATRA.Player.Silverlight.RenmeVo.Settings;
 
@@ -42,6 +40,11 @@ namespace TORVATRA.Player.Silverlight.RenmeVo.Media.ControlAPI
         /// メインビューモデル
         /// </summary>
         private MainBrowserViewModel _mainViewModel = null;
+
+        public LODLiveMediaModel(MainBrowserViewModel mainViewModel) : base(mainViewModel)
+        {
+            _mainViewModel = mainViewModel;
+        }
 
         /// <summary>
         /// メディアロード
@@ -101,7 +104,7 @@ namespace TORVATRA.Player.Silverlight.RenmeVo.Media.ControlAPI
             // The loading animation runs only in the waiting states (Buffering, Opening,
             // Individualizing, AcquiringLicense) and stops in all the others. States not listed
             // leave it unchanged.
-            switch (MediaElement.CurrentState)
+            switch ((System.Windows.Media.MediaElementState)MediaElement.CurrentState)
             {
                 case System.Windows.Media.MediaElementState.Buffering:
                     _mainViewModel.Animation.Start(MediaElement.CurrentState);

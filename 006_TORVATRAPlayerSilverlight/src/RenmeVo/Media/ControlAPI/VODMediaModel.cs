@@ -13,10 +13,8 @@ using TORVATRA.Player.Data;
 using System.Windows;
 using System.Net.Sockets;
 using TORVATRA.Player.Data.WWW;
-using System.Windows.Ink;
 using TORVATRA.Player.Model.WebAPI;
 using TORVATRA.File;
-using TORVATRA.Player.Silverlight.Message;
 using TORVATRA.Player.Silverlight.Model.ControlAPI;
 
 namespace TORVATRA.Player.Silverlight.RenmeVo.Media.ControlAPI
@@ -41,6 +39,11 @@ namespace TORVATRA.Player.Silverlight.RenmeVo.Media.ControlAPI
         /// メインビューモデル
         /// </summary>
         private MainBrowserViewModel _mainViewModel = null;
+
+        public VODMediaModel(MainBrowserViewModel mainViewModel) : base(mainViewModel)
+        {
+            _mainViewModel = mainViewModel;
+        }
 
         /// <summary>
         /// メディアロード
