@@ -3,7 +3,7 @@
 // the browser or out of the browser as asked, from the page's address given with --source (what
 // Application.Host.Source answers, with its query), runs the dispatcher until it is idle (at most ten
 // seconds: a playing video keeps it busy), and reports the RootVisual's type, its DataContext's type
-// and the DataContext's Title (what the player shows as playing).
+// (or that of the view it holds) and the DataContext's Title (what the player shows as playing).
 //
 //   SilverlightHost.exe <application assembly> [--oob] [--source=<address>] [Name=Value ...]
 using System;
@@ -43,6 +43,12 @@ public static class Program
         object root = app.RootVisual;
         FrameworkElement element = root as FrameworkElement;
         object dataContext = element == null ? null : element.DataContext;
+        System.Windows.Controls.Panel layout = element == null ? null : element.FindName("LayoutRoot") as System.Windows.Controls.Panel;
+        if (dataContext == null && layout != null)
+        {
+            // A screen that holds a view (RenmeVo's Main holds its LOD viewer): that view's DataContext.
+            dataContext = layout.Children.OfType<FrameworkElement>().Select(c => c.DataContext).FirstOrDefault(c => c != null);
+        }
         Console.WriteLine("RootVisual: " + (root == null ? "none" : root.GetType().FullName));
         Console.WriteLine("DataContext: " + (dataContext == null ? "none" : dataContext.GetType().FullName));
         PropertyInfo title = dataContext == null ? null : dataContext.GetType().GetProperty("Title");

@@ -6,10 +6,13 @@ using System.Net;
 using System.Text;
 using System.Windows;
 using System.Windows.Controls;
+using Microsoft.Web.Media.SmoothStreaming;
+using org.OpenVideoPlayer;
 using StoreServer;
 using TORVATRA.Error;
 using TORVATRA.Player.Data;
 using TORVATRA.Player.Data.WWW;
+using TORVATRA.Player.Silverlight.EvteNor.MediaElement;
 using TORVATRA.Player.Silverlight.RenmeVo.Model;
 using TORVATRA.Player.Silverlight.RenmeVo.ViewModel;
 using TORVATRA.Player.Silverlight.View;
@@ -112,6 +115,27 @@ public class RenmeVoJobTests : IDisposable
 		PlayerRun.Until(() => viewer.Find<System.Windows.Media.Animation.Storyboard>("mediaopen_animation").IsRunning);
 		PlayerRun.Until(() => PlayerRun.Playing(main));
 		Assert.False(main.Animation.IsRunning);
+	}
+
+	[Fact]
+	public void R3_TheLiveManagerStartsAnalyticsForTheLiveChannelsOnly()
+	{
+		MainViewModel main = PlayerRun.Start(true).Main();
+		LODLiveMediaElementManager manager = new LODLiveMediaElementManager(main, new SmoothStreamingMediaElement());
+		IPlayInfo live = new SamplePlaylist("<list><item><name>Live</name><url>http://" + PlayerRun.StoreHost + "/liveske48hd/Manifest</url></item></list>").Item[0].PlayInfo;
+		live.SelectPlayUri = live.PlayUris[0];
+		int calls = MediaAnalyticsHelper.Calls.Count;
+
+		manager.SetPlayInfo(live);
+		string[] made = MediaAnalyticsHelper.Calls.Skip(calls).ToArray();
+		Assert.Equal(3, made.Length);
+		Assert.EndsWith("AnalyticsConfigurationSKE.xml", made[0]);
+		Assert.Equal("SetData playerName=ExpEncoder3Player", made[2]);
+
+		IPlayInfo other = new SamplePlaylist("<list><item><name>Other</name><url>http://" + PlayerRun.StoreHost + "/manifests/trailer/Manifest</url></item></list>").Item[0].PlayInfo;
+		other.SelectPlayUri = other.PlayUris[0];
+		manager.SetPlayInfo(other);
+		Assert.Equal(calls + 3, MediaAnalyticsHelper.Calls.Count);
 	}
 
 	[Fact]
