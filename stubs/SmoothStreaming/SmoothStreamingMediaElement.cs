@@ -7,6 +7,7 @@
 // CurrentStateChanged; while it plays, its position follows the clock, and at the end it pauses
 // and raises MediaEnded. A manifest's best video track is the one it plays (PlaybackTrackChanged).
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -164,27 +165,32 @@ namespace Microsoft.Web.Media.SmoothStreaming
         /// <summary>Whether the content is protected: a manifest with Protection, or an ASF header with a content encryption object.</summary>
         private static bool IsProtected(Stream stream)
         {
+            Dictionary<Guid, byte[]> asf = AsfObjects(stream);
+            if (asf != null) return asf.ContainsKey(AsfContentEncryption);
+            long start = stream.Position;
+            try { return XElement.Load(stream).Element("Protection") != null; }
+            finally { stream.Position = start; }
+        }
+
+        /// <summary>The objects of an ASF header, by their GUID (null for a source that is not ASF).</summary>
+        private static Dictionary<Guid, byte[]> AsfObjects(Stream stream)
+        {
             long start = stream.Position;
             try
             {
                 BinaryReader reader = new BinaryReader(stream);
                 byte[] head = reader.ReadBytes(16);
-                if (head.Length < 16 || new Guid(head) != AsfHeader)
-                {
-                    stream.Position = start;
-                    return XElement.Load(stream).Element("Protection") != null;
-                }
+                if (head.Length < 16 || new Guid(head) != AsfHeader) return null;
                 reader.ReadUInt64();
                 uint count = reader.ReadUInt32();
                 reader.ReadBytes(2);
+                Dictionary<Guid, byte[]> objects = new Dictionary<Guid, byte[]>();
                 for (uint i = 0; i < count; i++)
                 {
                     Guid guid = new Guid(reader.ReadBytes(16));
-                    long size = (long)reader.ReadUInt64();
-                    if (guid == AsfContentEncryption) return true;
-                    reader.ReadBytes((int)size - 24);
+                    objects[guid] = reader.ReadBytes((int)reader.ReadUInt64() - 24);
                 }
-                return false;
+                return objects;
             }
             finally { stream.Position = start; }
         }
@@ -231,26 +237,13 @@ namespace Microsoft.Web.Media.SmoothStreaming
         /// <summary>The duration that the source declares: a Smooth Streaming manifest's, or an ASF header's play duration less its preroll.</summary>
         private TimeSpan ReadDuration(Stream stream)
         {
-            long start = stream.Position;
-            BinaryReader reader = new BinaryReader(stream);
-            byte[] head = reader.ReadBytes(16);
-            if (head.Length == 16 && new Guid(head) == AsfHeader)
+            Dictionary<Guid, byte[]> asf = AsfObjects(stream);
+            if (asf != null)
             {
-                reader.ReadUInt64();
-                uint count = reader.ReadUInt32();
-                reader.ReadBytes(2);
-                for (uint i = 0; i < count; i++)
-                {
-                    Guid guid = new Guid(reader.ReadBytes(16));
-                    long size = (long)reader.ReadUInt64();
-                    byte[] data = reader.ReadBytes((int)size - 24);
-                    if (guid != AsfFileProperties) continue;
-                    stream.Position = start;
-                    return TimeSpan.FromTicks(BitConverter.ToInt64(data, 40)) - TimeSpan.FromMilliseconds(BitConverter.ToInt64(data, 56));
-                }
-                throw new InvalidDataException("ASF header without file properties");
+                byte[] data;
+                if (!asf.TryGetValue(AsfFileProperties, out data)) throw new InvalidDataException("ASF header without file properties");
+                return TimeSpan.FromTicks(BitConverter.ToInt64(data, 40)) - TimeSpan.FromMilliseconds(BitConverter.ToInt64(data, 56));
             }
-            stream.Position = start;
             XElement manifest = XElement.Load(stream);
             long scale = (long?)manifest.Attribute("TimeScale") ?? TimeSpan.TicksPerSecond;
             // Smooth Streaming's choice here: the best video track that the manifest offers.
