@@ -41,6 +41,10 @@ namespace TORVATRA.Player.Silverlight.RenmeVo.Media.ControlAPI
         /// </summary>
         private MainBrowserViewModel _mainViewModel = null;
 
+        /// <summary>
+        /// コンストラクタ
+        /// </summary>
+        /// <param name="mainViewModel">メインビューモデル</param>
         public LODLiveMediaModel(MainBrowserViewModel mainViewModel) : base(mainViewModel)
         {
             _mainViewModel = mainViewModel;
