@@ -357,6 +357,10 @@ public class EvteNorJobTests : IDisposable
 		Assert.True(Application.Current.Host.Content.IsFullScreen);
 		UserInput.Click(player.Find<ToggleButton>("fullScreenToggle"));
 		Assert.False(Application.Current.Host.Content.IsFullScreen);
+
+		Dictionary<string, string> sample = new Dictionary<string, string> { { "Action", "sample" }, { "AutoPlay", "True" }, { "List", "<list><item><name>Trailer</name><url>http://" + PlayerRun.StoreHost + "/manifests/trailer/Manifest</url></item></list>" } };
+		PlayerRun.Start(false, sample, () => InitParams.UpdateInstance(sample));
+		PlayerRun.Until(() => System.Windows.Browser.HtmlPage.Window.Calls.Contains("resizePlayer(1280, 720)"));   // the page fits the video once it opens
 	}
 
 	[Fact]
