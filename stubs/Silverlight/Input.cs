@@ -3,7 +3,9 @@
 // presses a key, moves the mouse, drags a slider's thumb or drops files. Keys and drops bubble up
 // to the element's parents, as Silverlight's routed events do.
 using System;
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 
@@ -75,13 +77,19 @@ namespace System.Windows
         public static void PressKey(UIElement element, Key key)
         {
             KeyEventArgs e = new KeyEventArgs(key) { OriginalSource = element };
-            for (UIElement x = element; x != null && !e.Handled; x = (x as FrameworkElement)?.Parent as UIElement) x.OnKeyDown(e);
+            foreach (UIElement x in Route(element).TakeWhile(x => !e.Handled)) x.OnKeyDown(e);
         }
 
         public static void Drop(UIElement element, params FileInfo[] files)
         {
             DragEventArgs e = new DragEventArgs(files) { OriginalSource = element };
-            for (UIElement x = element; x != null && !e.Handled; x = (x as FrameworkElement)?.Parent as UIElement) x.OnDrop(e);
+            foreach (UIElement x in Route(element).TakeWhile(x => !e.Handled)) x.OnDrop(e);
+        }
+
+        /// <summary>The way a bubbling event goes: the element, then its parents up to the root.</summary>
+        private static IEnumerable<UIElement> Route(UIElement element)
+        {
+            for (UIElement x = element; x != null; x = (x as FrameworkElement)?.Parent as UIElement) yield return x;
         }
 
         public static void MouseEnter(UIElement element, Point at) { element.OnMouseEnter(new MouseEventArgs(at) { OriginalSource = element }); }

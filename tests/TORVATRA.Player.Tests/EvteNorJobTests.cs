@@ -39,10 +39,6 @@ public class EvteNorJobTests : IDisposable
 
 	string Video(string name, double seconds) { return PlayerRun.Wmv(PlayerRun.Playlist, prefix + name + ".wmv", seconds); }
 
-	static bool Playing(MainViewModel main) { return PlayerRun.Playing(main); }
-
-	static bool Plays(MainViewModel main, string name) { return PlayerRun.Plays(main, name); }
-
 	static IPlaylistItem Item(ListBox list, string name) { return list.Items.Cast<IPlaylistItem>().Single(i => i.Name.EndsWith(name)); }
 
 	/// <summary>Starts out of the browser and plays the named playlist video from the welcome list.</summary>
@@ -51,7 +47,7 @@ public class EvteNorJobTests : IDisposable
 		Player player = PlayerRun.Start(true);
 		ListBox welcome = player.Find<ListBox>("WelcomeWindow", "playlist");
 		UserInput.Select(welcome, Item(welcome, name));
-		PlayerRun.Until(() => Plays(player.Main(), prefix + name));
+		PlayerRun.Until(() => PlayerRun.Plays(player.Main(), prefix + name));
 		return player;
 	}
 
@@ -76,7 +72,7 @@ public class EvteNorJobTests : IDisposable
 		Player player = PlayerRun.Start(true);
 
 		UserInput.Click(player.Find<Button>("FileOpenBtn"));
-		PlayerRun.Until(() => Playing(player.Main()));
+		PlayerRun.Until(() => PlayerRun.Playing(player.Main()));
 
 		Assert.Equal("chosen", player.Main().Media.Title);
 	}
@@ -93,7 +89,7 @@ public class EvteNorJobTests : IDisposable
 		Assert.Equal(Visibility.Visible, player.Main().WelcomeWindowVisibility);
 
 		UserInput.Drop(dropArea, new FileInfo(PlayerRun.Wmv(elsewhere, "dropped.wmv", 5)));
-		PlayerRun.Until(() => Playing(player.Main()));
+		PlayerRun.Until(() => PlayerRun.Playing(player.Main()));
 		Assert.Equal("dropped", player.Main().Media.Title);
 	}
 
@@ -108,7 +104,7 @@ public class EvteNorJobTests : IDisposable
 			SilverlightRuntime.OutOfBrowser = true;
 			instance.SetValue(null, Activator.CreateInstance(typeof(LocalFileAssociationSettings), true));   // read the address as a new start does
 			Player player = PlayerRun.Start(true);
-			PlayerRun.Until(() => Playing(player.Main()));
+			PlayerRun.Until(() => PlayerRun.Playing(player.Main()));
 			Assert.Equal("passed", player.Main().Media.Title);
 		}
 		finally
@@ -158,7 +154,7 @@ public class EvteNorJobTests : IDisposable
 		MainViewModel main = player.Main();
 
 		UserInput.Select(welcome, Item(welcome, "a"));
-		PlayerRun.Until(() => Playing(main));
+		PlayerRun.Until(() => PlayerRun.Playing(main));
 		Assert.Equal(TimeSpan.FromSeconds(7), main.MediaElement.Duration);
 		Assert.Equal("00：07", main.TotalTime);
 
@@ -224,7 +220,7 @@ public class EvteNorJobTests : IDisposable
 		PlayerRun.Until(() => player.Find<TextBlock>("CurrentTimeElement").Text == "01：05");
 
 		main.MediaElement.Position = TimeSpan.FromSeconds(69.8);
-		PlayerRun.Until(() => Plays(main, prefix + "b"));
+		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "b"));
 		main.MediaElement.Position = TimeSpan.FromSeconds(69.8);
 		PlayerRun.Until(() => main.SelectedPlaylistItem == null);
 		Assert.True(main.MediaElement.IsStopped);
@@ -260,7 +256,7 @@ public class EvteNorJobTests : IDisposable
 
 		seekBar.Value = seekBar.Maximum;
 		UserInput.MouseLeftButtonDown(seekBar, new Point(100, 0));
-		PlayerRun.Until(() => Plays(main, prefix + "b"));
+		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "b"));
 	}
 
 	[Fact]
@@ -307,9 +303,9 @@ public class EvteNorJobTests : IDisposable
 		Assert.True(main.MediaElement.IsPlaying);
 
 		UserInput.PressKey(focus, Key.Down);
-		PlayerRun.Until(() => Plays(main, prefix + "b"));
+		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "b"));
 		UserInput.PressKey(focus, Key.Up);
-		PlayerRun.Until(() => Plays(main, prefix + "a"));
+		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "a"));
 
 		Application.Current.Host.Content.IsFullScreen = true;
 		UserInput.PressKey(focus, Key.Escape);
@@ -334,7 +330,7 @@ public class EvteNorJobTests : IDisposable
 
 		UserInput.Select(panelList, Item(panelList, "b"));
 		Assert.False(panelButton.IsChecked);
-		PlayerRun.Until(() => Plays(player.Main(), prefix + "b"));
+		PlayerRun.Until(() => PlayerRun.Plays(player.Main(), prefix + "b"));
 		Assert.Equal(Visibility.Visible, player.Find<UIElement>("PlayListWindow", "ChapterArea").Visibility);
 
 		Dictionary<string, string> sample = new Dictionary<string, string> { { "Action", "sample" }, { "List", "<list><item><name>Trailer</name><url>http://127.0.0.1:9/t.isml/Manifest</url></item></list>" } };
@@ -375,7 +371,7 @@ public class EvteNorJobTests : IDisposable
 
 		UserInput.Select(welcome, Item(welcome, "a"));
 		PlayerRun.Until(() => opening.IsRunning);
-		PlayerRun.Until(() => Playing(main));
+		PlayerRun.Until(() => PlayerRun.Playing(main));
 		Assert.False(opening.IsRunning);
 		Assert.False(main.Animation.IsRunning);
 

@@ -13,15 +13,10 @@ using Xunit;
 
 public class EvteNorStartTests
 {
-	static Player Start(bool outOfBrowser, Dictionary<string, string> initParams)
-	{
-		return PlayerRun.Start(outOfBrowser, initParams);
-	}
-
 	[Fact]
 	public void InTheBrowserThePlayerViewHasItsElementsAndTheBrowserViewModel()
 	{
-		Player player = Start(false, new Dictionary<string, string>
+		Player player = PlayerRun.Start(false, new Dictionary<string, string>
 		{
 			{ "Action", "sample" },
 			{ "List", "<list><item><name>Trailer</name><url>http://127.0.0.1:9/t.isml/Manifest</url></item></list>" },
@@ -39,7 +34,7 @@ public class EvteNorStartTests
 	[Fact]
 	public void OutOfTheBrowserTheDataContextIsTheLocalViewModel()
 	{
-		Player player = Start(true, new Dictionary<string, string>());
+		Player player = PlayerRun.Start(true, new Dictionary<string, string>());
 
 		Assert.IsType<MainLocalSilverlightViewModel>(player.DataContext);
 		Assert.IsType<SmoothStreamingMediaElement>(player.FindName("mediaElement"));

@@ -99,6 +99,12 @@ static class PlayerRun
 		Assert.True(SilverlightRuntime.DoEventsUntil(condition, TimeSpan.FromSeconds(10)));
 	}
 
+	/// <summary>The requests for the action that the store (the shared stand-in, or the one given) received, oldest first.</summary>
+	public static Received[] Requests(string action, Store store = null)
+	{
+		return (store ?? Store).Requests.Where(r => r.Action == action).ToArray();
+	}
+
 	/// <summary>Does what the user does and gives the text of the message box that it brings.</summary>
 	public static string Message(Action user)
 	{

@@ -44,8 +44,6 @@ public class RenmeVoJobTests : IDisposable
 		return screen.Children.OfType<LODViewer>().Single();
 	}
 
-	static Received[] Requests(Store store, string action) { return store.Requests.Where(r => r.Action == action).ToArray(); }
-
 	[Fact]
 	public void R1_TheLodViewerGetsItsInitFromTheServerAndPlaysTheChosenCamera()
 	{
@@ -106,12 +104,12 @@ public class RenmeVoJobTests : IDisposable
 	[Fact]
 	public void R4_TheLiveModelShowsACachedMandatoryUpdateAsksForNoticesAndAnimatesWhileOpening()
 	{
-		int notices = Requests(PlayerRun.Store, "info").Length;
+		int notices = PlayerRun.Requests("info").Length;
 		LODViewer viewer = Start("live01", () => PlayerRun.Stored.LocalPlayerInfo = "<info><message>Please%20update.</message><update_must>1</update_must></info>");   // cached for this version
 		MainViewModel main = (MainViewModel)viewer.DataContext;
 
 		PlayerRun.Until(() => ChildWindow.Open.OfType<InformationWindow>().Any());
-		PlayerRun.Until(() => Requests(PlayerRun.Store, "info").Length > notices);
+		PlayerRun.Until(() => PlayerRun.Requests("info").Length > notices);
 		PlayerRun.Until(() => viewer.Find<System.Windows.Media.Animation.Storyboard>("mediaopen_animation").IsRunning);
 		PlayerRun.Until(() => PlayerRun.Playing(main));
 		Assert.False(main.Animation.IsRunning);
@@ -159,12 +157,12 @@ public class RenmeVoJobTests : IDisposable
 	{
 		MainViewModel main = PlayerRun.Start(true).Main();
 		RenmeVoLocal settings = new RenmeVoLocal();
-		int checks = Requests(PlayerRun.Store, "isdev").Length;
+		int checks = PlayerRun.Requests("isdev").Length;
 		try
 		{
 			PlayerRun.Stored.LicenseUid = "";
 			Assert.False(settings.ExcuteLicenseUidSetting(main));
-			PlayerRun.Until(() => Requests(PlayerRun.Store, "isdev").Length == checks + 1);
+			PlayerRun.Until(() => PlayerRun.Requests("isdev").Length == checks + 1);
 
 			PlayerRun.Stored.LicenseUid = "u-1";
 			PlayerRun.Stored.AppId = "";
@@ -174,7 +172,7 @@ public class RenmeVoJobTests : IDisposable
 			PlayerRun.Stored.AppId = "a-1";
 			PlayerRun.Stored.CurrentLicenseUid = "u-0";
 			Assert.False(settings.ExcuteLicenseUidSetting(main));
-			PlayerRun.Until(() => Requests(PlayerRun.Store, "isdev").Length == checks + 2);
+			PlayerRun.Until(() => PlayerRun.Requests("isdev").Length == checks + 2);
 
 			PlayerRun.Stored.CurrentLicenseUid = "u-1";
 			bool ready = false;

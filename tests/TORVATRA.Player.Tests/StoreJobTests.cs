@@ -42,8 +42,6 @@ public class StoreJobTests : IDisposable
 
 	static string At(string path) { return "http://" + Host + path; }
 
-	static Received[] Requests(string action) { return PlayerRun.Store.Requests.Where(r => r.Action == action).ToArray(); }
-
 	/// <summary>Starts in the browser on a page with these init parameters.</summary>
 	static MainBrowserViewModel StartPage(params string[] nameValues)
 	{
@@ -71,7 +69,7 @@ public class StoreJobTests : IDisposable
 		Assert.Equal(new object[] { "videos", 7, 1, Host, "2", 30, 120 }, new object[] { page.Service, page.GroupID, page.FirstPlay, page.Category, page.ViewFlag, page.Volume, page.Time });
 		Assert.Equal(new[] { "One", "Two" }, page.Playlist.Item.Select(i => i.Name));
 		Assert.Equal(Host, main.WebServerSettings.WebAPIHost);
-		Assert.Equal(Host, Requests("sample").Last().Host);
+		Assert.Equal(Host, PlayerRun.Requests("sample").Last().Host);
 		Assert.Equal(0.3, main.MediaElement.Volume, 3);
 		Assert.NotNull(main.BitrateDisplay);
 	}
@@ -93,19 +91,19 @@ public class StoreJobTests : IDisposable
 	{
 		PlayerRun.Store.Purchase("p01");
 		PlayerRun.Store.Purchase("p02");
-		int pages = Requests("nextlist").Length;
+		int pages = PlayerRun.Requests("nextlist").Length;
 		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video"));
 
 		PlayerRun.Until(() => main.PlayInfo is PurchasedPlayInfo);
 		PlayerRun.Until(() => main.Playlist.Item.Count == 3 && ((PurchasedPlaylist)main.Playlist).IsEndOfList);
 		Assert.Equal(new[] { "First video", "Second video 1", "Second video 2" }, main.Playlist.Item.Select(i => i.Name));
-		Assert.Equal(new[] { "0", "2" }, Requests("nextlist").Skip(pages).Select(r => r.Parameters["index"]));
+		Assert.Equal(new[] { "0", "2" }, PlayerRun.Requests("nextlist").Skip(pages).Select(r => r.Parameters["index"]));
 		Assert.Equal("c01", ((PurchasedPlayInfo)main.PlayInfo).ContentID);
 		Assert.Equal(new Uri(At(Licence)), ((PurchasedPlayInfo)main.PlayInfo).LisenseServerUri);
 
 		string refused = PlayerRun.Message(() => StartPage("AutoPlay", "True", "Action", "playlist", "Service", "monthly", "FirstPlay", "0", "List", Purchased("p03", "Third%20video")));
 		Assert.StartsWith(main.MessageResource.ERR_LoginWindow_ErrorCode + "201", refused);
-		Assert.Equal("p03", Requests("playlist").Last().Parameters["pid"]);
+		Assert.Equal("p03", PlayerRun.Requests("playlist").Last().Parameters["pid"]);
 	}
 
 	static string Url(int bitrate, string query = "")
@@ -167,7 +165,7 @@ public class StoreJobTests : IDisposable
 		Assert.Equal(new[] { "Front", "Side" }, main.CamList.Cast<LODLiveStageInfo>().Select(c => c.CamName));
 		Assert.Same(main.CamList[0], main.PlayInfo);
 		Assert.Equal(new Uri(At("/manifests/live01-1/Manifest")), main.PlayInfo.PlayUris[0].Url);
-		Received stage = Requests("livelod").Last();
+		Received stage = PlayerRun.Requests("livelod").Last();
 		Assert.Equal(new[] { "1", "30", "live01" }, new[] { stage.Parameters["is_all_cam_info"], stage.Parameters["time"], stage.Parameters["pid"] });
 		Assert.NotNull(main.BitrateDisplay);
 	}
@@ -196,7 +194,7 @@ public class StoreJobTests : IDisposable
 		Player player = (Player)Application.Current.RootVisual;
 
 		PlayerRun.Until(() => player.Find<UIElement>("CaptionListBtn").Visibility == Visibility.Visible);
-		Received types = Requests("subtitlestype").Last();
+		Received types = PlayerRun.Requests("subtitlestype").Last();
 		Assert.Equal(new[] { "c01", "p01", "1" }, new[] { types.Parameters["cid"], types.Parameters["pid"], types.Parameters["part"] });
 		PlayerRun.Until(() => main.CaptionsPresenter.IsSelectableLanguage("en") && main.CaptionsPresenter.IsSelectableLanguage("ja"));
 		ListBox languages = player.Find<ListBox>("CaptionLanguageList");
@@ -212,7 +210,7 @@ public class StoreJobTests : IDisposable
 		Player local = PlayerRun.Start(true);
 		UserInput.Click(local.Find<Button>("FileOpenBtn"));
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
-		Received download = Requests("subtitlestype").Last();
+		Received download = PlayerRun.Requests("subtitlestype").Last();
 		Assert.Equal("c01", download.Parameters["cid"]);
 		Assert.Equal(40, download.Parameters["hash"].Length);
 	}
@@ -231,7 +229,7 @@ public class StoreJobTests : IDisposable
 
 		string empty = PlayerRun.Message(() => UserInput.Click(login.Find<Button>("OKButton")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, empty);
-		Assert.Equal("", Requests("dl").Last().Parameters["id"]);
+		Assert.Equal("", PlayerRun.Requests("dl").Last().Parameters["id"]);
 
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any(w => w != login));   // the refusal asks again
 		LoginWindow again = ChildWindow.Open.OfType<LoginWindow>().Last();
@@ -239,7 +237,7 @@ public class StoreJobTests : IDisposable
 		again.Find<PasswordBox>("PasswordBox").Password = "secret";
 		string refused = PlayerRun.Message(() => UserInput.Click(again.Find<Button>("OKButton")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, refused);
-		Received signIn = Requests("dl").Last();
+		Received signIn = PlayerRun.Requests("dl").Last();
 		Assert.Equal(new[] { "user@example.test", "secret" }, new[] { signIn.Parameters["id"], signIn.Parameters["pass"] });
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any(w => w != login && w != again));   // asked again, the refused licence forgotten
 		Assert.Null(PlayerRun.Stored.LicenseInfo);
@@ -248,7 +246,7 @@ public class StoreJobTests : IDisposable
 		Player keyed = PlayerRun.Start(true);
 		string byKey = PlayerRun.Message(() => UserInput.Click(keyed.Find<Button>("FileOpenBtn")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, byKey);
-		Assert.Equal("k-1", Requests("dl").Last().Parameters["license_key"]);
+		Assert.Equal("k-1", PlayerRun.Requests("dl").Last().Parameters["license_key"]);
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 	}
 
@@ -341,7 +339,7 @@ public class StoreJobTests : IDisposable
 			new GetLoginUriModel(main, asf).execute();
 			PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 			Assert.Equal(Licence, main.LicenseProcessSettings.LicenseUri.AbsolutePath);
-			Assert.Equal("c04", Requests("initdlparam").Last().Parameters["content_id"]);
+			Assert.Equal("c04", PlayerRun.Requests("initdlparam").Last().Parameters["content_id"]);
 
 			WebInitParam shop = new WebInitParam("<initdlparam><license_url>" + At(Licence) + "</license_url><shop_url>" + At("/shop/p04") + "</shop_url><shop>videos</shop></initdlparam>", asf);
 			string refused = PlayerRun.Message(() => new GetPurchasedDataModel(main, shop).execute());
@@ -352,7 +350,7 @@ public class StoreJobTests : IDisposable
 			PlayerRun.Until(() => PlayerRun.Stored.LicenseInfo != null);
 			Assert.Equal(new Uri(At(Licence)), PlayerRun.Stored.LicenseInfo.ServerUri);
 			Assert.Equal(40, PlayerRun.Stored.LicenseInfo.UID.Length);
-			Assert.Equal("videos", Requests("purchasedata").Last().Parameters["shop"]);
+			Assert.Equal("videos", PlayerRun.Requests("purchasedata").Last().Parameters["shop"]);
 		}
 	}
 
