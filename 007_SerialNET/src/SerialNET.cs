@@ -370,7 +370,7 @@ namespace SerialNET
 		// param variables
 		private int m_baud_rate = 9600;
 		private int m_com_port = 1;
-		private Parity m_parity = Parity.None;
+		private Parity m_parity = Parity.No;
 		private StopBits m_stop_bits = StopBits.One;
 		private int m_byte_size = 8;
 		private int m_timeout = 0;

@@ -4,7 +4,8 @@ namespace SerialNET
 {
 	public enum Parity
 	{
-		None = 0
+		None = 0,
+		No = None
 	}
 
 	public enum StopBits

@@ -115,8 +115,7 @@ namespace System.Windows
         }
     }
 
-    public enum MessageBoxButton { OK, OKCancel }
-    public enum MessageBoxResult { None = 0, OK = 1, Cancel = 2 }
+    public enum MessageBoxResult { None = 0, OK = 1 }
 
     /// <summary>Shows nothing: the text goes to standard error and to Shown, and the answer is OK.</summary>
     public static class MessageBox
@@ -127,11 +126,6 @@ namespace System.Windows
         public static IList<string> Shown { get { lock (shown) return shown.ToList(); } }
 
         public static MessageBoxResult Show(string messageBoxText)
-        {
-            return Show(messageBoxText, "", MessageBoxButton.OK);
-        }
-
-        public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button)
         {
             Console.Error.WriteLine("MessageBox: " + messageBoxText);
             lock (shown) shown.Add(messageBoxText);
@@ -196,8 +190,7 @@ namespace System.Windows.Resources
 {
     public class StreamResourceInfo
     {
-        public StreamResourceInfo(Stream stream, string contentType) { Stream = stream; ContentType = contentType; }
+        public StreamResourceInfo(Stream stream, string contentType) { Stream = stream; }
         public Stream Stream { get; private set; }
-        public string ContentType { get; private set; }
     }
 }

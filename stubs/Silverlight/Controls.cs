@@ -15,7 +15,6 @@ namespace System.Windows.Controls
     public class Control : FrameworkElement
     {
         public Brush Foreground { get; set; }
-        public Brush Background { get; set; }
         public double FontSize { get; set; }
         public bool IsEnabled { get; set; }
         public Control() { IsEnabled = true; FontSize = 11; }
@@ -61,7 +60,6 @@ namespace System.Windows.Controls
     {
         public Panel() { Children = new UIElementCollection(this); }
         public UIElementCollection Children { get; private set; }
-        public Brush Background { get; set; }
     }
 
     public class Grid : Panel

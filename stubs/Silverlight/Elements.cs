@@ -111,11 +111,7 @@ namespace System.Windows
 
     public class UIElement : DependencyObject
     {
-        public UIElement() { Opacity = 1; IsHitTestVisible = true; }
-
         public Visibility Visibility { get; set; }
-        public double Opacity { get; set; }
-        public bool IsHitTestVisible { get; set; }
 
         private readonly List<KeyValuePair<RoutedEvent, Delegate>> handlers = new List<KeyValuePair<RoutedEvent, Delegate>>();
 
@@ -167,7 +163,6 @@ namespace System.Windows
         public FrameworkElement() { Width = double.NaN; Height = double.NaN; Resources = new ResourceDictionary(); }
 
         public string Name { get; set; }
-        public object Tag { get; set; }
         public double Width { get; set; }
         public double Height { get; set; }
         public double ActualWidth { get { return double.IsNaN(Width) ? 0 : Width; } }

@@ -82,12 +82,12 @@ namespace System.Windows.Media
 
         private Action<bool> done;
 
-        /// <summary>Asks for the licence; done is told whether one was granted.</summary>
+        /// <summary>Asks for the licence, from the override or else from the server that the content names; done is told whether one was granted.</summary>
         public void Acquire(Uri licenseServerUri, Action<bool> done)
         {
             this.done = done;
             string challenge = "<Challenge><LA><CustomData>" + System.Security.SecurityElement.Escape(ChallengeCustomData ?? "") + "</CustomData></LA></Challenge>";
-            try { OnAcquireLicense(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(challenge)), licenseServerUri); }
+            try { OnAcquireLicense(new MemoryStream(System.Text.Encoding.UTF8.GetBytes(challenge)), LicenseServerUriOverride ?? licenseServerUri); }
             catch (Exception) { Done(false); }
         }
 

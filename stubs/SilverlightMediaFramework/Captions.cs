@@ -1,6 +1,6 @@
 // Stand-in for the Silverlight Media Framework's captions (the timed-text style, caption regions and
 // elements, and the presenter that shows them) and its GetVisualChild extension. The presenter is a
-// renderer: it draws nothing, and UpdateCaptions only works out which captions are shown at a position.
+// renderer: it draws nothing.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -94,19 +94,11 @@ namespace Microsoft.SilverlightMediaFramework.Core.Accessibility.Controls
 
     public class CaptionsPresenter : ItemsControl
     {
-        public CaptionsPresenter() { ShownCaptions = new CaptionElement[0]; }
-
         public Size RenderSize { get { return new Size(ActualWidth, ActualHeight); } }
         public event SizeChangedEventHandler SizeChanged;
 
-        /// <summary>The captions shown after the last UpdateCaptions.</summary>
-        public IList<CaptionElement> ShownCaptions { get; private set; }
-
-        public void UpdateCaptions(TimeSpan mediaPosition, bool isSeeking)
-        {
-            ShownCaptions = Items.OfType<CaptionBlockRegion>().Where(r => r.CaptionRegion != null)
-                .SelectMany(r => r.CaptionRegion.Children).Where(c => c.Begin <= mediaPosition && mediaPosition < c.End).ToList();
-        }
+        /// <summary>Would draw the captions of its regions that the position falls in; nothing is drawn here.</summary>
+        public void UpdateCaptions(TimeSpan mediaPosition, bool isSeeking) { }
     }
 }
 

@@ -3,7 +3,7 @@
 // MediaOpened and Stopped) with the duration that the source declares: an ASF (.wmv) header's play
 // duration, or a Smooth Streaming manifest's Duration. Protected content (a manifest with
 // Protection, an ASF file with a content encryption object) first asks its LicenseAcquirer for a
-// licence and fails without one. A source that cannot be read raises MediaFailed. Play, Pause and Stop change its state, and each state change raises
+// licence, from the server that a manifest's PlayReady header names (none for an ASF file), and fails without one. A source that cannot be read raises MediaFailed. Play, Pause and Stop change its state, and each state change raises
 // CurrentStateChanged; while it plays, its position follows the clock, and at the end it pauses
 // and raises MediaEnded. A manifest's best video track is the one it plays (PlaybackTrackChanged).
 using System;
@@ -11,6 +11,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Text;
 using System.Threading;
 using System.Windows;
 using System.Windows.Media;
@@ -158,7 +159,7 @@ namespace Microsoft.Web.Media.SmoothStreaming
             bool isProtected;
             try { isProtected = IsProtected(stream); }
             catch (Exception e) { Failed(new Exception("3001 AG_E_INVALID_FILE_FORMAT", e)); return; }
-            if (isProtected) AcquireLicense(ticket, () => ReadDuration(stream));
+            if (isProtected) AcquireLicense(ticket, LicenseServerOf(stream), () => ReadDuration(stream));
             else Opened(ticket, () => ReadDuration(stream));
         }
 
@@ -195,12 +196,34 @@ namespace Microsoft.Web.Media.SmoothStreaming
             finally { stream.Position = start; }
         }
 
+        /// <summary>
+        /// The licence server that a manifest's PlayReady header names: the LA_URL of the WRM header in its
+        /// PlayReady object (length, record count, then the record's type, length and UTF-16 text). Null for an
+        /// ASF file (WMDRM names none to the acquirer) or a header that names none.
+        /// </summary>
+        private static Uri LicenseServerOf(Stream stream)
+        {
+            if (AsfObjects(stream) != null) return null;
+            long start = stream.Position;
+            try
+            {
+                XElement header = XElement.Load(stream).Descendants("ProtectionHeader").FirstOrDefault();
+                if (header == null) return null;
+                byte[] pro = Convert.FromBase64String(header.Value.Trim());
+                string wrm = Encoding.Unicode.GetString(pro, 10, BitConverter.ToUInt16(pro, 8));
+                XElement url = XElement.Parse(wrm).Descendants().FirstOrDefault(e => e.Name.LocalName == "LA_URL");
+                return url == null ? null : new Uri(url.Value.Trim());
+            }
+            catch (Exception) { return null; }
+            finally { stream.Position = start; }
+        }
+
         /// <summary>Protected content opens once its licence acquirer has a licence; without one it fails.</summary>
-        private void AcquireLicense(int ticket, Func<TimeSpan> read)
+        private void AcquireLicense(int ticket, Uri licenseServerUri, Func<TimeSpan> read)
         {
             CurrentState = SmoothStreamingMediaElementState.AcquiringLicense;
             if (LicenseAcquirer == null) { Failed(new Exception("6001 AG_E_LICENSE_ACQUISITION_FAILED")); return; }
-            LicenseAcquirer.Acquire(null, granted => Dispatcher.BeginInvoke(() =>
+            LicenseAcquirer.Acquire(licenseServerUri, granted => Dispatcher.BeginInvoke(() =>
             {
                 if (ticket != opening) return;
                 if (!granted) { Failed(new Exception("6001 AG_E_LICENSE_ACQUISITION_FAILED")); return; }

@@ -159,8 +159,8 @@ public class EvteNorJobTests : IDisposable
 		Assert.Equal("00：07", main.TotalTime);
 
 		File.Delete(gone);
-		string[] unreadable = { main.MessageResource.Err_PlayerContenerIF_DL_FileOpen_IOException_Win, main.MessageResource.Err_PlayerContenerIF_DL_FileOpen_IOException_Mac };
-		Assert.Contains(PlayerRun.Message(() => UserInput.Select(welcome, Item(welcome, "gone"))).Split('\n')[0], unreadable);
+		string unreadable = System.Environment.OSVersion.Platform == PlatformID.MacOSX ? main.MessageResource.Err_PlayerContenerIF_DL_FileOpen_IOException_Mac : main.MessageResource.Err_PlayerContenerIF_DL_FileOpen_IOException_Win;
+		Assert.Equal(unreadable, PlayerRun.Message(() => UserInput.Select(welcome, Item(welcome, "gone"))).Split('\n')[0]);
 		Assert.False(main.MediaElement.IsOpen);
 	}
 
@@ -372,14 +372,12 @@ public class EvteNorJobTests : IDisposable
 		UserInput.Select(welcome, Item(welcome, "a"));
 		PlayerRun.Until(() => opening.IsRunning);
 		PlayerRun.Until(() => PlayerRun.Playing(main));
-		Assert.False(opening.IsRunning);
-		Assert.False(main.Animation.IsRunning);
+		Assert.False(PlayerRun.Animating(player));
 
 		string message = PlayerRun.Message(() => UserInput.Select(welcome, Item(welcome, "broken")));
 		Assert.StartsWith(main.MessageResource.Err_PlayerContenerIF_DL_FileOpen_ParameterException + "\n", message);
 		PlayerRun.Pump(100);
-		Assert.False(main.Animation.IsRunning);
-		Assert.False(player.Find<Storyboard>("communicating_animation").IsRunning);
+		Assert.False(PlayerRun.Animating(player));
 		Assert.Equal(Visibility.Visible, player.Find<UIElement>("WelcomeWindow").Visibility);
 		Assert.False(main.MediaElement.IsOpen);
 	}

@@ -32,7 +32,7 @@ static class PlayerRun
 		WebRequest.DefaultWebProxy = new WebProxy("http://" + StoreHost, true);   // as http_proxy does: every store host is the stand-in
 	}
 
-	static string Root()
+	public static string Root()
 	{
 		string folder = AppDomain.CurrentDomain.BaseDirectory;
 		while (!File.Exists(Path.Combine(folder, "TORVATRA.sln"))) folder = Path.GetDirectoryName(folder.TrimEnd('/'));
@@ -77,6 +77,9 @@ static class PlayerRun
 		System.Windows.Controls.Panel layout = element.FindName("LayoutRoot") as System.Windows.Controls.Panel;
 		return layout == null ? null : layout.Children.OfType<FrameworkElement>().Select(c => c.DataContext).OfType<MainViewModel>().FirstOrDefault();
 	}
+
+	/// <summary>Whether one of the view's loading animations (its storyboards) runs.</summary>
+	public static bool Animating(FrameworkElement view) { return view.Resources.Values.OfType<System.Windows.Media.Animation.Storyboard>().Any(s => s.IsRunning); }
 
 	public static bool Playing(MainViewModel main) { return main.MediaElement != null && main.MediaElement.IsPlaying; }
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Net;
+using System.Reflection;
 using System.Text;
 using System.Windows;
 using System.Windows.Controls;
@@ -15,6 +16,7 @@ using TORVATRA.Player.Data.WWW;
 using TORVATRA.Player.Silverlight.EvteNor.MediaElement;
 using TORVATRA.Player.Silverlight.RenmeVo.Model;
 using TORVATRA.Player.Silverlight.RenmeVo.ViewModel;
+using TORVATRA.Player.Silverlight.Settings;
 using TORVATRA.Player.Silverlight.View;
 using TORVATRA.Player.Silverlight.ViewModel;
 using Xunit;
@@ -62,21 +64,22 @@ public class RenmeVoJobTests : IDisposable
 		Assert.Equal("1500/1500kbps", viewer.Find<Button>("CtrBitrate").Content);
 	}
 
-	/// <summary>A store of its own: protected live stages, one a trial product that the code names.</summary>
+	/// <summary>A store of its own: protected live stages, a trial product that the code names, whose header names no licence server, and one whose header names it (as the example data's do).</summary>
 	Store ProtectedStages()
 	{
 		string manifests = Path.Combine(elsewhere, "manifests");
 		Directory.CreateDirectory(manifests);
 		File.WriteAllText(Path.Combine(manifests, "Manifest"), "<SmoothStreamingMedia TimeScale=\"10000000\" Duration=\"36000000000\"><Protection><ProtectionHeader>PlayReady</ProtectionHeader></Protection></SmoothStreamingMedia>");
-		string cam = "<cam no=\"1\" name=\"Front\" cid=\"{0}\"><url>/manifests/Manifest?u=1</url><url>/manifests/Manifest?u=2</url></cam>";
+		File.Copy(Path.Combine(PlayerRun.Root(), "stubs", "StoreServer", "data", "manifests", "p01", "Manifest"), Path.Combine(manifests, "Named"));
+		string cam = "<cam no=\"1\" name=\"Front\" cid=\"{0}\"><url>/manifests/{1}?u=1</url><url>/manifests/{1}?u=2</url></cam>";
 		File.WriteAllText(Path.Combine(elsewhere, "catalogue.xml"), "<catalogue isdev=\"yes\" license=\"/playready/rightsmanager.asmx\" page=\"2\">"
-			+ "<stage pid=\"trial\" shop=\"lod\" name=\"Trial\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "ske48trial00") + "</stage>"
-			+ "<stage pid=\"paid\" shop=\"lod\" name=\"Paid\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "lp01") + "</stage></catalogue>");
+			+ "<stage pid=\"trial\" shop=\"lod\" name=\"Trial\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "ske48trial00", "Manifest") + "</stage>"
+			+ "<stage pid=\"paid\" shop=\"lod\" name=\"Paid\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "lp01", "Named") + "</stage></catalogue>");
 		return new Store(elsewhere);
 	}
 
 	[Fact]
-	public void R2_ALiveLicenceErrorTriesTheNextUrlAndIsSilentOnlyForTheTrialProductsThatTheCodeNames()
+	public void R2_ALiveLicenceErrorTriesTheNextUrlAndIsSilentForTheTrialProductsThatTheCodeNamesAndARefusedGuestGetsTheLoginOverlay()
 	{
 		Store store = ProtectedStages();
 		IWebProxy proxy = WebRequest.DefaultWebProxy;
@@ -90,9 +93,10 @@ public class RenmeVoJobTests : IDisposable
 			Assert.Equal(new[] { "1", "1", "2" }, store.Requests.Where(r => r.Path == "/manifests/Manifest").Select(r => r.Parameters["u"]));
 			Assert.Equal(shown, MessageBox.Shown.Count);
 
-			LODViewer paid = null;
-			string message = PlayerRun.Message(() => paid = Start("paid"));
-			Assert.StartsWith(((MainViewModel)paid.DataContext).MessageResource.Err_PlayerContenerIF_MediaFailed_MissingContents, message);
+			LODViewer paid = Start("paid");
+			PlayerRun.Until(() => paid.Find<UIElement>("error_login").Visibility == Visibility.Visible);
+			Assert.Equal("mediarights.videostore.example", store.Requests.Single(r => r.Path == "/playready/rightsmanager.asmx").Host);   // the server that its header names
+			Assert.Equal(shown, MessageBox.Shown.Count);
 		}
 		finally
 		{
@@ -112,7 +116,7 @@ public class RenmeVoJobTests : IDisposable
 		PlayerRun.Until(() => PlayerRun.Requests("info").Length > notices);
 		PlayerRun.Until(() => viewer.Find<System.Windows.Media.Animation.Storyboard>("mediaopen_animation").IsRunning);
 		PlayerRun.Until(() => PlayerRun.Playing(main));
-		Assert.False(main.Animation.IsRunning);
+		Assert.False(PlayerRun.Animating(viewer));
 	}
 
 	[Fact]
@@ -153,22 +157,28 @@ public class RenmeVoJobTests : IDisposable
 	}
 
 	[Fact]
-	public void R6_TheLicenceUidIsSetUpInItsOrder()
+	public void R6_TheStartEmptiesTheStoredAppIdAndTheLicenceUidIsSetUpInItsOrder()
 	{
+		PlayerRun.Stored.AppId = "app-prev-session";
+		typeof(EvteNorSettings).GetField("_evteNorSettings", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, null);   // a new process
+		Start("live01");
+		Assert.Equal("", PlayerRun.Stored.AppId);
+		PlayerRun.Stored.OpenApiSettings = null;   // EvteNor, started below, has no OpenAPI sign-in
+
 		MainViewModel main = PlayerRun.Start(true).Main();
 		RenmeVoLocal settings = new RenmeVoLocal();
 		int checks = PlayerRun.Requests("isdev").Length;
 		try
 		{
+			PlayerRun.Stored.LicenseUid = "u-1";
+			Assert.False(settings.ExcuteLicenseUidSetting(main));
+			PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
+
 			PlayerRun.Stored.LicenseUid = "";
 			Assert.False(settings.ExcuteLicenseUidSetting(main));
 			PlayerRun.Until(() => PlayerRun.Requests("isdev").Length == checks + 1);
 
 			PlayerRun.Stored.LicenseUid = "u-1";
-			PlayerRun.Stored.AppId = "";
-			Assert.False(settings.ExcuteLicenseUidSetting(main));
-			PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
-
 			PlayerRun.Stored.AppId = "a-1";
 			PlayerRun.Stored.CurrentLicenseUid = "u-0";
 			Assert.False(settings.ExcuteLicenseUidSetting(main));

@@ -178,7 +178,7 @@ public class StoreJobTests : IDisposable
 		Player player = (Player)Application.Current.RootVisual;
 
 		PlayerRun.Until(() => player.Find<UIElement>("LoginErrorText").Visibility == Visibility.Visible);
-		Assert.False(main.Animation.IsRunning);
+		Assert.False(PlayerRun.Animating(player));
 
 		PlayerRun.Stored.LicenseUid = "u-1";   // a signed-in user's licence UID, sent as the licenseUID cookie
 		string refused = PlayerRun.Message(() => StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video")));

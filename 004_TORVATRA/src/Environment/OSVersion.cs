@@ -8,9 +8,9 @@ namespace TORVATRA.Environment
         public enum Type
         {
             Windows,
-            WindowsNT,
+            WindowsNT = Windows,
             mac,
-            OSX,
+            OSX = mac,
             Linux,
         }
 

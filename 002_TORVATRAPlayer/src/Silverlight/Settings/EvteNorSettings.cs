@@ -51,10 +51,6 @@ namespace TORVATRA.Player.Silverlight.Settings {
     /// </summary>
     private EvteNorSettings() {
       
-      // This writes an empty AppId to storage on every construction, overwriting any stored value
-      // for the new process.
-      AppId = "";
-
       // ApplicationSettings can throw when isolated storage is unavailable or disabled. A null
       // store turns the class into a read-only set of defaults.
       try {
@@ -63,6 +59,10 @@ namespace TORVATRA.Player.Silverlight.Settings {
       catch (Exception) {
         _settings = null;
       }
+
+      // This writes an empty AppId to storage on every construction, overwriting any stored value
+      // for the new process.
+      AppId = "";
 
       IsDevelopment = null;
 

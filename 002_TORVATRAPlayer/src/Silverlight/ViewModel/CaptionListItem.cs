@@ -7,13 +7,10 @@ namespace TORVATRA.Player.Silverlight.ViewModel
 	/// </summary>
 	public class CaptionListItem
 	{
-		private readonly CaptionListViewModel _captionList;
-
 		/// <param name="captionList">字幕リスト</param>
 		/// <param name="language">言語コードと表示名</param>
 		public CaptionListItem(CaptionListViewModel captionList, KeyValuePair<string, string> language)
 		{
-			_captionList = captionList;
 			Code = language.Key;
 			Name = language.Value;
 		}
@@ -23,8 +20,5 @@ namespace TORVATRA.Player.Silverlight.ViewModel
 
 		/// <summary>表示名</summary>
 		public string Name { get; private set; }
-
-		/// <summary>選択中の言語か</summary>
-		public bool IsSelected { get { return Code == _captionList.SelectedLanguage; } }
 	}
 }

@@ -1,5 +1,6 @@
 using System;
 using System.Windows.Controls;
+using System.Windows.Interactivity;
 
 using TORVATRA.Common;
 using TORVATRA.Error;

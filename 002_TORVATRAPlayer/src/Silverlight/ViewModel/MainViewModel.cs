@@ -22,6 +22,8 @@ using TORVATRA.Player.Silverlight.View;
 using TORVATRA.Player.Settings;
 using TORVATRA.Player.SmoothStreaming;
 using TORVATRA.Player.ViewModel;
+using Microsoft.SilverlightMediaFramework.Core;
+using Microsoft.SilverlightMediaFramework.Utilities;
 
 namespace TORVATRA.Player.Silverlight.ViewModel
 {

@@ -1,6 +1,7 @@
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
+using System.Windows.Interactivity;
 using TORVATRA.Common;
 using TORVATRA.Environment;
 using TORVATRA.Error;

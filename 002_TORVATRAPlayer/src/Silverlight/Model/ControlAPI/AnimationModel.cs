@@ -18,7 +18,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 	/// <summary>
 	/// 読み込み中アニメーション（通信中、メディアを開いている、バッファ中、ライセンス取得中）の表示を担当
 	/// </summary>
-	public class AnimationModel : ViewModelBase, IMediaAnimation
+	public class AnimationModel : IMediaAnimation
 	{
 		private static Logger log = new Logger(typeof(AnimationModel));
 		private static ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.CONTROL, MinorCode.ZZZEMPTY, ProcessType.AnimationModel);
@@ -32,14 +32,10 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		{
 			if (mainViewModel == null) { throw new ArgumentNullAssert("mainViewModel", 0, _errorType); }
 			_mainViewModel = mainViewModel;
-			State = SmoothStreamingMediaElementState.Closed;
 		}
 
-		/// <summary>アニメーション表示中か</summary>
-		public bool IsRunning { get; private set; }
-
-		/// <summary>表示中のアニメーションの状態（通信中は -1、それ以外はメディアの状態）</summary>
-		public int State { get; private set; }
+		/// <summary>最後に始めたアニメーション（無ければ null）</summary>
+		private Storyboard _storyboard;
 
 		/// <summary>
 		/// 状態に合ったアニメーションを始めます。
@@ -48,20 +44,15 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		public void Start(int state)
 		{
 			log.Debug("アニメーション開始 state=" + state);
-			StoryboardOf(State).Stop();
-			State = state;
-			IsRunning = true;
-			StoryboardOf(state).Begin();
-			RaisePropertyChanged("State");
-			RaisePropertyChanged("IsRunning");
+			Stop();
+			_storyboard = StoryboardOf(state);
+			_storyboard.Begin();
 		}
 
 		/// <summary>アニメーションを止めます。</summary>
 		public void Stop()
 		{
-			StoryboardOf(State).Stop();
-			IsRunning = false;
-			RaisePropertyChanged("IsRunning");
+			if (_storyboard != null) _storyboard.Stop();
 		}
 
 		/// <summary>状態に応じたビューのストーリーボード（通信中、オープン中、バッファ中、ライセンス取得中）</summary>

@@ -1,6 +1,7 @@
 using System;
 using System.Windows;
 using System.Windows.Controls;
+using Microsoft.SilverlightMediaFramework.Core;
 using TORVATRA.Common;
 using TORVATRA.Error;
 using TORVATRA.Log;
