@@ -1,7 +1,8 @@
 // Stand-in for the Silverlight controls and panels that the player's views and code use (the core
 // controls, the sdk's Label and ChildWindow, OpenFileDialog). Plain: properties keep their values,
 // panels keep their children, nothing is drawn; a child window's Show and Close only change its state.
-// Buttons, toggles, lists and sliders raise the events that a user's input (UserInput) raises.
+// Buttons, toggles, lists and sliders raise the events that a user's input (UserInput) raises. A list
+// box holds, as its template does, a ScrollViewer with a ListBoxItem for each item, made from ItemTemplate.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -18,6 +19,9 @@ namespace System.Windows.Controls
         public double FontSize { get; set; }
         public bool IsEnabled { get; set; }
         public Control() { IsEnabled = true; FontSize = 11; }
+
+        /// <summary>The root of what the control's template makes (null: it has no parts of its own).</summary>
+        internal FrameworkElement TemplateRoot { get; set; }
     }
 
     public class ContentControl : Control
@@ -141,10 +145,12 @@ namespace System.Windows.Controls
         public IEnumerable ItemsSource
         {
             get { return itemsSource; }
-            set { itemsSource = value; Items = value == null ? new List<object>() : value.Cast<object>().ToList(); }
+            set { itemsSource = value; Items = value == null ? new List<object>() : value.Cast<object>().ToList(); OnItemsChanged(); }
         }
 
         public IList<object> Items { get; private set; }
+
+        internal virtual void OnItemsChanged() { }
     }
 
     public delegate void SelectionChangedEventHandler(object sender, SelectionChangedEventArgs e);
@@ -154,6 +160,37 @@ namespace System.Windows.Controls
     }
 
     public class ListBox : Primitives.Selector
+    {
+        private readonly ScrollViewer host = new ScrollViewer();
+        public ListBox() { host.Parent = this; TemplateRoot = host; }
+
+        private DataTemplate itemTemplate;
+        /// <summary>What each item looks like: its element is made anew for each item, with the item as its DataContext.</summary>
+        public DataTemplate ItemTemplate
+        {
+            get { return itemTemplate; }
+            set { itemTemplate = value; OnItemsChanged(); }
+        }
+
+        internal override void OnItemsChanged()
+        {
+            StackPanel panel = new StackPanel();
+            foreach (object item in Items)
+            {
+                ListBoxItem container = new ListBoxItem();
+                panel.Children.Add(container);
+                container.Content = itemTemplate == null ? item : itemTemplate.LoadContent();
+                container.DataContext = item;
+            }
+            host.Content = panel;
+        }
+    }
+
+    public class ListBoxItem : ContentControl
+    {
+    }
+
+    public class CheckBox : Primitives.ToggleButton
     {
     }
 

@@ -36,7 +36,7 @@ namespace System.Windows.Media
 
     public enum MediaElementState { Closed, Opening, Buffering, Playing, Paused, Stopped, Individualizing, AcquiringLicense }
 
-    /// <summary>The visual tree as the elements hold it: panels' children, content and borders' child.</summary>
+    /// <summary>The visual tree as the elements hold it: panels' children, what a control's template makes, content and borders' child.</summary>
     public static class VisualTreeHelper
     {
         private static List<DependencyObject> Children(DependencyObject reference)
@@ -44,6 +44,8 @@ namespace System.Windows.Media
             List<DependencyObject> list = new List<DependencyObject>();
             Panel panel = reference as Panel;
             if (panel != null) list.AddRange(panel.Children.Cast<DependencyObject>());
+            Control control = reference as Control;
+            if (control != null && control.TemplateRoot != null) list.Add(control.TemplateRoot);
             UserControl user = reference as UserControl;
             if (user != null && user.Content != null) list.Add(user.Content);
             ContentControl content = reference as ContentControl;

@@ -1,7 +1,8 @@
 // Stand-in for the XAML parser behind Silverlight's Application.LoadComponent: it creates a view's
 // elements with their XAML types, nests them as the XAML does, sets the attributes that map to plain
 // properties (text, numbers, enums, booleans), applies {Binding} attribute values, fills attached
-// collections (Interaction.Triggers) and registers each x:Name in the view's name scope.
+// collections (Interaction.Triggers), keeps a DataTemplate's XAML to be made for each item, and
+// registers each x:Name in the view's name scope.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -26,12 +27,21 @@ namespace System.Windows.Markup
 
 namespace System.Windows
 {
+    /// <summary>An item's look, kept as XAML: LoadContent makes its element anew.</summary>
+    public class DataTemplate : DependencyObject
+    {
+        private readonly XElement xaml;
+        internal DataTemplate(XElement xaml) { this.xaml = xaml; }
+        public DependencyObject LoadContent() { return XamlLoader.LoadTemplate(xaml); }
+    }
+
     internal static class XamlLoader
     {
         private const string Presentation = "http://schemas.microsoft.com/winfx/2006/xaml/presentation";
         private const string Sdk = "http://schemas.microsoft.com/winfx/2006/xaml/presentation/sdk";
         private const string Xaml = "http://schemas.microsoft.com/winfx/2006/xaml";
         private const string Interactivity = "http://schemas.microsoft.com/expression/2010/interactivity";
+        private const string Interactions = "http://schemas.microsoft.com/expression/2010/interactions";
 
         private static readonly string[] PresentationNamespaces =
         {
@@ -51,9 +61,16 @@ namespace System.Windows
         private static object Create(XElement xml, Dictionary<string, object> scope, FrameworkElement context)
         {
             Type type = ResolveType(xml.Name);
+            if (type == typeof(DataTemplate)) return new DataTemplate(xml.Elements().Single());
             object instance = Activator.CreateInstance(type);
             Fill(instance, xml, scope, context);
             return instance;
+        }
+
+        /// <summary>Makes the element that a template's XAML describes, in a name scope of its own.</summary>
+        internal static FrameworkElement LoadTemplate(XElement xml)
+        {
+            return (FrameworkElement)Create(xml, new Dictionary<string, object>(), null);
         }
 
         /// <summary>Fills an instance from its XAML; context is the element whose DataContext its bindings read.</summary>
@@ -138,6 +155,11 @@ namespace System.Windows
             {
                 Assembly.Load("System.Windows.Interactivity");
                 candidates = new[] { "System.Windows.Interactivity." + name.LocalName };
+            }
+            else if (ns == Interactions)
+            {
+                Assembly.Load("Microsoft.Expression.Interactions");
+                candidates = new[] { "Microsoft.Expression.Interactivity.Core." + name.LocalName };
             }
             else if (ns == Sdk) candidates = new[] { "System.Windows.Controls." + name.LocalName };
             else if (ns.StartsWith("clr-namespace:", StringComparison.Ordinal))

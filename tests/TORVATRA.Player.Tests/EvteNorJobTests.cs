@@ -115,7 +115,7 @@ public class EvteNorJobTests : IDisposable
 	}
 
 	[Fact]
-	public void L5_L10_TheSettingsPanelShowsTheVersionAndSwitchesTheSortedLocalPlaylist()
+	public void L5_L10_TheSettingsPanelShowsWithItsToggleTheVersionAndSwitchesTheSortedLocalPlaylistAndHidesWhenThePlaylistOpens()
 	{
 		Video("b", 5);
 		Video("a", 5);
@@ -124,6 +124,10 @@ public class EvteNorJobTests : IDisposable
 		Player player = PlayerRun.Start(true);
 		ToggleButton playlistSwitch = player.Find<ToggleButton>("SettingWindow", "PlayListSettingBtn");
 		ListBox panelList = player.Find<ListBox>("PlayListWindow", "playlist");
+		UIElement settings = player.Find<UIElement>("SettingWindow");
+		Assert.Equal(Visibility.Collapsed, settings.Visibility);
+		UserInput.Click(player.Find<ToggleButton>("SettingBtn"));
+		Assert.Equal(Visibility.Visible, settings.Visibility);
 
 		MessageResourceViewModel texts = player.Main().MessageResource;
 		Assert.Equal(texts.UI_Setting_VersionInfomation_Prefix + ServiceCode.Instance.ApplicationVersion + texts.UI_Setting_VersionInfomation_Suffix, player.Find<TextBlock>("SettingWindow", "VersionText").Text);
@@ -142,6 +146,10 @@ public class EvteNorJobTests : IDisposable
 		Assert.False(PlayerRun.Stored.IsUseLocalPlayList);
 		Assert.Empty(panelList.Items);
 		Assert.Equal(Visibility.Visible, player.Find<UIElement>("PlayListWindow", "PlayListOFF").Visibility);
+
+		UserInput.Click(player.Find<ToggleButton>("PlayListBtn"));
+		Assert.False(player.Find<ToggleButton>("SettingBtn").IsChecked);
+		Assert.Equal(Visibility.Collapsed, settings.Visibility);
 	}
 
 	[Fact]
@@ -165,7 +173,7 @@ public class EvteNorJobTests : IDisposable
 	}
 
 	[Fact]
-	public void L7_ChaptersAreAddedRemovedFollowedAndDeletedInTheChapterFile()
+	public void L7_ChaptersAreAddedRemovedFollowedAndTheMarkedOnesDeletedInTheChapterFile()
 	{
 		Video("a", 30);
 		Player player = PlayFromWelcome("a");
@@ -196,9 +204,11 @@ public class EvteNorJobTests : IDisposable
 		Assert.InRange(main.MediaElement.Position.TotalSeconds, 5, 5.5);
 		PlayerRun.Pump(100);
 
-		((ChapterItem)chapters.Items[0]).IsDelete = true;   // its check box in the list
-		PlayerRun.Pump(100);
-		UserInput.Click(player.Find<Button>("PlayListWindow", "ChapterDeleteBtn"));
+		Button delete = player.Find<Button>("PlayListWindow", "ChapterDeleteBtn");
+		Assert.False(delete.IsEnabled);
+		UserInput.Click(PlayerRun.Below(chapters).OfType<CheckBox>().Single());   // the chapter's check box in the list
+		PlayerRun.Until(() => delete.IsEnabled);
+		UserInput.Click(delete);
 		Assert.Equal("", File.ReadAllText(file));
 		Assert.Empty(chapters.Items);
 	}
@@ -282,7 +292,7 @@ public class EvteNorJobTests : IDisposable
 	}
 
 	[Fact]
-	public void T4_TheKeysPlayPauseMoveChaptersAndItemsAndLeaveFullScreen()
+	public void T4_TheKeysPlayPauseAndMoveChaptersAndItems()
 	{
 		Video("a", 30);
 		Video("b", 30);
@@ -306,30 +316,29 @@ public class EvteNorJobTests : IDisposable
 		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "b"));
 		UserInput.PressKey(focus, Key.Up);
 		PlayerRun.Until(() => PlayerRun.Plays(main, prefix + "a"));
-
-		Application.Current.Host.Content.IsFullScreen = true;
-		UserInput.PressKey(focus, Key.Escape);
-		Assert.False(Application.Current.Host.Content.IsFullScreen);
 	}
 
 	[Fact]
-	public void T5_ThePlaylistPanelTogglesAndPlaysTheSelectionAndTheBrowserVersionHidesChapters()
+	public void T5_ThePlaylistPanelShowsWithItsToggleAndHidesAndPlaysTheSelectionAndTheBrowserVersionHidesChapters()
 	{
 		Video("a", 20);
 		Video("b", 20);
 		Player player = PlayFromWelcome("a");
 		ToggleButton panelButton = player.Find<ToggleButton>("PlayListBtn");
-		ToggleButton settingButton = player.Find<ToggleButton>("SettingBtn");
+		UIElement panel = player.Find<UIElement>("PlayListWindow");
 		ListBox panelList = player.Find<ListBox>("PlayListWindow", "playlist");
 		Assert.Equal(prefix + "a", ((IPlaylistItem)panelList.SelectedItem).Name);
+		Assert.Equal(Visibility.Collapsed, panel.Visibility);
 
-		UserInput.Click(settingButton);
 		UserInput.Click(panelButton);
-		Assert.True(panelButton.IsChecked);
-		Assert.False(settingButton.IsChecked);
+		Assert.Equal(Visibility.Visible, panel.Visibility);
+		UserInput.Click(panelButton);
+		Assert.Equal(Visibility.Collapsed, panel.Visibility);
+		UserInput.Click(panelButton);
 
 		UserInput.Select(panelList, Item(panelList, "b"));
 		Assert.False(panelButton.IsChecked);
+		Assert.Equal(Visibility.Collapsed, panel.Visibility);
 		PlayerRun.Until(() => PlayerRun.Plays(player.Main(), prefix + "b"));
 		Assert.Equal(Visibility.Visible, player.Find<UIElement>("PlayListWindow", "ChapterArea").Visibility);
 
@@ -341,7 +350,7 @@ public class EvteNorJobTests : IDisposable
 	}
 
 	[Fact]
-	public void T6_TheWindowSizeIsRestoredAndTheToggleSwitchesFullScreen()
+	public void T6_TheWindowSizeIsRestoredAndFullScreenAndItsToggleStayInStep()
 	{
 		PlayerRun.Stored.WindowWidth = 800;
 		PlayerRun.Stored.WindowHeight = 450;
@@ -349,10 +358,22 @@ public class EvteNorJobTests : IDisposable
 		Assert.Equal(800, Application.Current.MainWindow.Width);
 		Assert.Equal(450, Application.Current.MainWindow.Height);
 
-		UserInput.Click(player.Find<ToggleButton>("fullScreenToggle"));
+		ToggleButton toggle = player.Find<ToggleButton>("fullScreenToggle");
+		UserInput.Click(toggle);
 		Assert.True(Application.Current.Host.Content.IsFullScreen);
-		UserInput.Click(player.Find<ToggleButton>("fullScreenToggle"));
+		UserInput.Click(toggle);
 		Assert.False(Application.Current.Host.Content.IsFullScreen);
+
+		UserInput.Click(toggle);
+		UserInput.PressKey(player.Find<UIElement>("focus_label"), Key.Escape);
+		Assert.False(Application.Current.Host.Content.IsFullScreen);
+		Assert.False(toggle.IsChecked);
+
+		UserInput.Click(toggle);
+		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "chosen.wmv", 5);
+		UserInput.Click(player.Find<Button>("FileOpenBtn"));
+		Assert.False(Application.Current.Host.Content.IsFullScreen);
+		Assert.False(toggle.IsChecked);
 
 		Dictionary<string, string> sample = new Dictionary<string, string> { { "Action", "sample" }, { "AutoPlay", "True" }, { "List", "<list><item><name>Trailer</name><url>http://" + PlayerRun.StoreHost + "/manifests/trailer/Manifest</url></item></list>" } };
 		PlayerRun.Start(false, sample, () => InitParams.UpdateInstance(sample));

@@ -78,6 +78,17 @@ static class PlayerRun
 		return layout == null ? null : layout.Children.OfType<FrameworkElement>().Select(c => c.DataContext).OfType<MainViewModel>().FirstOrDefault();
 	}
 
+	/// <summary>The elements below this one in the visual tree, parents first.</summary>
+	public static IEnumerable<DependencyObject> Below(DependencyObject element)
+	{
+		for (int i = 0; i < System.Windows.Media.VisualTreeHelper.GetChildrenCount(element); i++)
+		{
+			DependencyObject child = System.Windows.Media.VisualTreeHelper.GetChild(element, i);
+			yield return child;
+			foreach (DependencyObject below in Below(child)) yield return below;
+		}
+	}
+
 	/// <summary>Whether one of the view's loading animations (its storyboards) runs.</summary>
 	public static bool Animating(FrameworkElement view) { return view.Resources.Values.OfType<System.Windows.Media.Animation.Storyboard>().Any(s => s.IsRunning); }
 

@@ -11,7 +11,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 	/// <summary>
 	/// フルスクリーン切り替えと、動画に合わせたウィンドウサイズ変更を担当
 	/// </summary>
-	public class ChangeDisplayModeModel
+	public class ChangeDisplayModeModel : ViewModelBase
 	{
 		private static Logger log = new Logger(typeof(ChangeDisplayModeModel));
 		private static ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.CONTROL, MinorCode.ZZZEMPTY, ProcessType.DISPLAYSETTING);
@@ -22,11 +22,14 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		{
 			if (mainViewModel == null) { throw new ArgumentNullAssert("mainViewModel", 0, _errorType); }
 			_mainViewModel = mainViewModel;
-			ChangeDisplayModeCommand = new Command(ChangeDisplayMode);
 		}
 
-		/// <summary>全画面の切り替えコマンド（全画面ボタン）</summary>
-		public Command ChangeDisplayModeCommand { get; private set; }
+		/// <summary>全画面か（全画面ボタンのチェック）。ボタンで変わると切り替えます。</summary>
+		public bool IsFullScreen
+		{
+			get { return Application.Current.Host.Content.IsFullScreen; }
+			set { if (value != IsFullScreen) ChangeDisplayMode(); }
+		}
 
 		/// <summary>フルスクリーンと通常表示を切り替えます。</summary>
 		public void ChangeDisplayMode(object sender = null)
@@ -34,6 +37,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 			var content = Application.Current.Host.Content;
 			content.IsFullScreen = !content.IsFullScreen;
 			log.Debug("表示モード変更 fullscreen=" + content.IsFullScreen);
+			RaisePropertyChanged("IsFullScreen");
 		}
 
 		/// <summary>ブラウザ外実行時、ウィンドウを動画の本来のサイズにします。</summary>
