@@ -376,8 +376,9 @@ public class EvteNorJobTests : IDisposable
 		Assert.False(toggle.IsChecked);
 
 		Dictionary<string, string> sample = new Dictionary<string, string> { { "Action", "sample" }, { "AutoPlay", "True" }, { "List", "<list><item><name>Trailer</name><url>http://" + PlayerRun.StoreHost + "/manifests/trailer/Manifest</url></item></list>" } };
+		int calls = PlayerRun.CallCount;
 		PlayerRun.Start(false, sample, () => InitParams.UpdateInstance(sample));
-		PlayerRun.Until(() => System.Windows.Browser.HtmlPage.Window.Calls.Contains("resizePlayer(1280, 720)"));   // the page fits the video once it opens
+		PlayerRun.Until(() => System.Windows.Browser.HtmlPage.Window.Calls.Skip(calls).Contains("resizePlayer(1280, 720)"));   // the page fits the video once it opens
 	}
 
 	[Fact]

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Windows;
 using System.Windows.Browser;
 using Microsoft.Web.Media.SmoothStreaming;
@@ -16,6 +17,7 @@ public class EvteNorStartTests
 	[Fact]
 	public void InTheBrowserThePlayerViewHasItsElementsAndTheBrowserViewModel()
 	{
+		int calls = PlayerRun.CallCount;
 		Player player = PlayerRun.Start(false, new Dictionary<string, string>
 		{
 			{ "Action", "sample" },
@@ -28,7 +30,7 @@ public class EvteNorStartTests
 		Assert.IsType<VolumeButton>(player.FindName("volumeButton"));
 		Assert.IsType<PlayList>(player.FindName("PlayListWindow"));
 		Assert.IsType<System.Windows.Media.Animation.Storyboard>(player.FindName("licensing_animation"));
-		Assert.Contains("resizePlayer(640, 480)", HtmlPage.Window.Calls);
+		Assert.Contains("resizePlayer(640, 480)", HtmlPage.Window.Calls.Skip(calls));
 	}
 
 	[Fact]

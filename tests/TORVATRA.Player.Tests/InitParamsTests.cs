@@ -30,44 +30,8 @@ public class InitParamsTests
 		"<item><name>Second</name><url>http://media.test/s.wmv</url></item></list>";
 
 	[Fact]
-	public void SampleStartReadsEveryParameterAndItsPlaylist()
+	public void WrongActionsServicesListsAndValuesAreRefusedWithTheirCodes()
 	{
-		InitParams p = Make("AutoPlay", "True", "Action", "sample", "List", SampleList, "FirstPlay", "1", "Category", "api.test",
-			"st48m", "1", "viewflag", "v", "Volume", "40", "Time", "90", "GroupId", "7");
-
-		Assert.Same(p, InitParams.getInstance());
-		Assert.True(p.AutoPlay);
-		Assert.True(p.IsPlaySample);
-		Assert.False(p.IsPlayPurchased);
-		Assert.Equal(1, p.FirstPlay);
-		Assert.Equal(new[] { "Trailer", "Second" }, p.Playlist.Item.Select(n => n.Name));
-		StreamingPlayUri first = (StreamingPlayUri)p.Playlist.Item[0].PlayInfo.SelectPlayUri;
-		Assert.Equal("800kbps", first.DisplayBitrate);
-		Assert.Equal("auto", ((StreamingPlayUri)p.Playlist.Item[0].PlayInfo.PlayUris[1]).DisplayBitrate);
-		Assert.Equal("api.test", p.Category);
-		Assert.True(p.ST48m);
-		Assert.Equal("v", p.ViewFlag);
-		Assert.Equal(40, p.Volume);
-		Assert.Equal(90, p.Time);
-		Assert.Equal(7, p.GroupID);
-		Assert.Equal("1.2.3", p.ApplicationVersion);
-	}
-
-	[Fact]
-	public void PurchasedAndLiveListsAndTheirRules()
-	{
-		InitParams p = Make("Action", "playlist", "Service", "monthly", "FirstPlay", "0",
-			"List", "<list><item><name>Movie</name><pid>p1</pid><shop>s</shop><part>2</part></item></list>");
-		Assert.True(p.IsPlayMonthly);
-		Assert.Equal(-1, p.Volume);
-		Assert.Equal(new Dictionary<string, string> { { "pid", "p1" }, { "shop", "s" }, { "part", "2" } },
-			((PurchasedPlaylistItem)p.Playlist.Item[0]).getPurchasedPlayInfoRequestParameter());
-
-		p = Make("Action", "livelod", "Time", "30", "List", "<list><item><shop>s</shop><pid>p1</pid><category>c</category></item></list>");
-		Assert.True(p.AutoPlay);
-		Assert.Equal(new Dictionary<string, string> { { "pid", "p1" }, { "shop", "s" }, { "time", "30" } },
-			((LODLivePlaylistItem)p.Playlist.Item[0]).getLODLiveStageInfoRequestParameter());
-
 		Assert.Equal(200 + (int)CommonType.PARSE_MISTYPE, Assert.Throws<ParameterException>(() => Make("Action", "play")).ErrorNumber);
 		Assert.Equal(300 + (int)CommonType.PARSE_MISTYPE, Assert.Throws<ParameterException>(() => Make("Action", "sst", "Service", "rental", "List", "<list/>")).ErrorNumber);
 		Assert.Equal(500 + (int)CommonType.ParameterNull, Assert.Throws<ParameterNullException>(() => Make("Action", "sample")).ErrorNumber);

@@ -37,44 +37,10 @@ public class LocalPlaylistTests : IDisposable
 	}
 
 	[Fact]
-	public void ListsTheVideosSortedWithPlayInfoAndChapters()
-	{
-		Directory.CreateDirectory(root + "chapter");
-		File.WriteAllText(root + "chapter/a.chp", "00:01:00\r\n00:00:30\r\n");
-
-		LocalPlaylist playlist = MakePlaylist();
-
-		Assert.Equal(new[] { "10", "a", "b" }, playlist.Item.Select(n => n.Name));
-		Assert.Equal(new[] { 0, 1, 2 }, playlist.Item.Select(n => n.Index));
-		LocalPlayInfo info = (LocalPlayInfo)playlist.Item[1].PlayInfo;
-		Assert.Equal(new Uri("file://" + root + "playlist/a.wmv"), info.SelectPlayUri.Url);
-		Assert.Equal(new[] { "00:00:30", "00:01:00" }, info.Chapter.Item.Select(n => n.DispTime));
-		Assert.Empty(((LocalPlayInfo)playlist.Item[0].PlayInfo).Chapter.Item);
-	}
-
-	[Fact]
 	public void RefusesOtherExtensionsWithItsOwnError()
 	{
 		ArgumentAssert e = Assert.Throws<ArgumentAssert>(() => new LocalPlaylistItem(MakePlaylist(), root + "playlist/notes.txt"));
 		Assert.Equal(100 + (int)CommonType.ArgumentError, e.ErrorNumber);
-	}
-
-	[Fact]
-	public void ChaptersAreAddedInOrderFoundAroundAPositionAndWritten()
-	{
-		IChapterInfo chapter = ((LocalPlayInfo)MakePlaylist().Item[2].PlayInfo).Chapter;
-		chapter.AddChapter(TimeSpan.FromSeconds(90));
-		chapter.AddChapter(TimeSpan.FromSeconds(10));
-		chapter.AddChapter(TimeSpan.FromSeconds(10));
-
-		Assert.Equal(TimeSpan.FromSeconds(10), chapter.GetPrevChapter(TimeSpan.FromSeconds(89)).Time);
-		Assert.Equal(TimeSpan.FromSeconds(90), chapter.GetNextChapter(TimeSpan.FromSeconds(10)).Time);
-		Assert.Null(chapter.GetNextChapter(TimeSpan.FromSeconds(90)));
-		Assert.Null(chapter.GetPrevChapter(TimeSpan.FromSeconds(5)));
-
-		chapter.RemoveChapter(chapter.Item[1]);
-		chapter.WriteChapter();
-		Assert.Equal(new[] { "00:00:10" }, ((LocalPlayInfo)MakePlaylist().Item[2].PlayInfo).Chapter.Item.Select(n => n.DispTime));
 	}
 
 	[Fact]

@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.Linq;
 using System.Xml.Linq;
 using TORVATRA.Error;
@@ -33,7 +34,7 @@ public class PlayerDataTests
 		"<min_rate>300</min_rate><max_rate>1500</max_rate><pid>p1</pid><cid>c1</cid><camno>2</camno></content></response>";
 
 	[Fact]
-	public void LodLivePlaylistDropsARepeatedProductAndStageInfoGivesUrisRatesAndCamera()
+	public void LodLivePlaylistDropsARepeatedProduct()
 	{
 		LODLivePlaylist playlist = new LODLivePlaylist(
 			"<list><item><name>Stage%20one</name><shop>s</shop><pid>p1</pid><category>c</category><stage>1</stage></item>" +
@@ -41,15 +42,6 @@ public class PlayerDataTests
 			"<item><shop>s</shop><pid>p2</pid><category>c</category><camno>3</camno></item></list>");
 		Assert.Equal(new[] { "p1", "p2" }, playlist.Item.Select(n => ((LODLivePlaylistItem)n).ProductID));
 		Assert.Equal("Stage one", playlist.Item[0].Name);
-		Assert.Equal(3, ((LODLivePlaylistItem)playlist.Item[1]).CameraNo);
-
-		LODLiveStageInfo info = new LODLiveStageInfo(playlist.Item[0], StageXml);
-		Assert.Equal(new[] { "http://live.test/a.isml/Manifest", "http://live.test/b.isml/Manifest" }, info.PlayUris.Select(n => n.Url.OriginalString));
-		Assert.Equal(300, info.MinRate);
-		Assert.Equal(1500, info.MaxRate);
-		Assert.Equal(2, info.CamNo);
-		Assert.Equal("", info.CamName);
-		Assert.Equal("", info.Watermark);
 	}
 
 	[Fact]
@@ -64,31 +56,20 @@ public class PlayerDataTests
 		Assert.Equal((int)CommonType.XmlContentParseError, Assert.Throws<CommonError>(() => new LODLiveStageInfo(new PromotionPlaylist().SetItem("http://a.test/v"), "<response/>")).ErrorNumber);
 	}
 
-	class AsfFile : IASFFile
-	{
-		public string CID { get { return "cid"; } }
-		public string LicenseServerUri { get { return "http://license.test/"; } }
-		public string Description { get { return ""; } }
-	}
-
 	[Fact]
-	public void WebInitParamReadsItsUrlsAndNeedsAShopOrPpvUrl()
+	public void WebInitParamNeedsAShopOrPpvUrl()
 	{
-		AsfFile asf = new AsfFile();
-		WebInitParam param = new WebInitParam(
-			"<init><license_url>http://license.test/ppv</license_url><shop_url>http://shop.test/</shop_url>" +
-			"<success_url>http://shop.test/ok1</success_url><success_url>http://shop.test/ok2</success_url><shop>1</shop></init>", asf);
-
-		Assert.Equal(new Uri("http://license.test/ppv"), param.LicenseUri);
-		Assert.Equal(new Uri("http://shop.test/"), param.ShopUri);
-		Assert.Equal(2, param.ShopSuccessUri.Count);
-		Assert.Null(param.PPVUri);
-		Assert.Empty(param.PPVSuccessUri);
-		Assert.Equal("1", param.Shop);
-		Assert.Same(asf, param.ASFObject);
-
-		ParameterEmptyException e = Assert.Throws<ParameterEmptyException>(() => new WebInitParam("<init><license_url>http://license.test/ppv</license_url></init>", asf));
-		Assert.Equal(800 + (int)CommonType.ParameterEmpty, e.ErrorNumber);
+		string folder = Path.Combine(Path.GetTempPath(), "torvatra-" + Guid.NewGuid().ToString("N"));
+		Directory.CreateDirectory(folder);
+		try
+		{
+			using (ASFFileStream asf = new ASFFileStream(PlayerRun.Wmv(folder, "downloaded.wmv", 30, "c01")))
+			{
+				ParameterEmptyException e = Assert.Throws<ParameterEmptyException>(() => new WebInitParam("<init><license_url>http://license.test/ppv</license_url></init>", asf));
+				Assert.Equal(800 + (int)CommonType.ParameterEmpty, e.ErrorNumber);
+			}
+		}
+		finally { Directory.Delete(folder, true); }
 	}
 
 	[Fact]

@@ -113,13 +113,19 @@ static class PlayerRun
 		Assert.True(SilverlightRuntime.DoEventsUntil(condition, TimeSpan.FromSeconds(10)));
 	}
 
-	/// <summary>The requests for the action that the store (the shared stand-in, or the one given) received, oldest first.</summary>
-	public static Received[] Requests(string action, Store store = null)
+	/// <summary>How many requests the store has received so far: a test's own are those that come after.</summary>
+	public static int RequestCount { get { return Store.Requests.Count; } }
+
+	/// <summary>The requests for the action that the store received after the first since of them all, oldest first.</summary>
+	public static Received[] Requests(string action, int since = 0)
 	{
-		return (store ?? Store).Requests.Where(r => r.Action == action).ToArray();
+		return Store.Requests.Skip(since).Where(r => r.Action == action).ToArray();
 	}
 
 	/// <summary>Does what the user does and gives the text of the message box that it brings.</summary>
+	/// <summary>How many script calls the page's window has had so far: a test's own are those that come after.</summary>
+	public static int CallCount { get { return System.Windows.Browser.HtmlPage.Window.Calls.Count; } }
+
 	public static string Message(Action user)
 	{
 		int shown = MessageBox.Shown.Count;

@@ -49,9 +49,10 @@ public class RenmeVoJobTests : IDisposable
 	[Fact]
 	public void R1_TheLodViewerGetsItsInitFromTheServerAndPlaysTheChosenCamera()
 	{
+		int since = PlayerRun.RequestCount;
 		LODViewer viewer = Start("live01");
 		LODLiveBrowserViewModel main = Assert.IsType<LODLiveBrowserViewModel>(viewer.DataContext);
-		Received init = PlayerRun.Store.Requests.Last(r => r.Action == "livelod" && !r.Parameters.ContainsKey("is_all_cam_info"));
+		Received init = PlayerRun.Requests("livelod", since).First();
 		Assert.Equal(new[] { "live01", "lod" }, new[] { init.Parameters["pid"], init.Parameters["shop"] });
 		Assert.Equal("Live stage", main.Playlist.Item[0].Name);   // the title that the server gave
 		PlayerRun.Until(() => PlayerRun.Plays(main, "Live stage"));

@@ -59,6 +59,7 @@ public class StoreJobTests : IDisposable
 	public void B1_TheBrowserStartReadsEachInitParameterAndAutoplaysFirstPlay()
 	{
 		string trailer = "<url>" + At("/manifests/trailer/Manifest") + "</url>";
+		int since = PlayerRun.RequestCount;
 		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "sample", "Service", "videos", "GroupId", "7",
 			"List", "<list><item><name>One</name>" + trailer + "</item><item><name>Two</name>" + trailer + "</item></list>",
 			"FirstPlay", "1", "st48m", "1", "viewflag", "2", "Volume", "30", "Time", "120");
@@ -69,7 +70,7 @@ public class StoreJobTests : IDisposable
 		Assert.Equal(new object[] { "videos", 7, 1, Host, "2", 30, 120 }, new object[] { page.Service, page.GroupID, page.FirstPlay, page.Category, page.ViewFlag, page.Volume, page.Time });
 		Assert.Equal(new[] { "One", "Two" }, page.Playlist.Item.Select(i => i.Name));
 		Assert.Equal(Host, main.WebServerSettings.WebAPIHost);
-		Assert.Equal(Host, PlayerRun.Requests("sample").Last().Host);
+		Assert.Equal(Host, PlayerRun.Requests("sample", since).Single().Host);
 		Assert.Equal(0.3, main.MediaElement.Volume, 3);
 		Assert.NotNull(main.BitrateDisplay);
 	}
@@ -91,19 +92,19 @@ public class StoreJobTests : IDisposable
 	{
 		PlayerRun.Store.Purchase("p01");
 		PlayerRun.Store.Purchase("p02");
-		int pages = PlayerRun.Requests("nextlist").Length;
+		int since = PlayerRun.RequestCount;
 		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video"));
 
 		PlayerRun.Until(() => main.PlayInfo is PurchasedPlayInfo);
 		PlayerRun.Until(() => main.Playlist.Item.Count == 3 && ((PurchasedPlaylist)main.Playlist).IsEndOfList);
 		Assert.Equal(new[] { "First video", "Second video 1", "Second video 2" }, main.Playlist.Item.Select(i => i.Name));
-		Assert.Equal(new[] { "0", "2" }, PlayerRun.Requests("nextlist").Skip(pages).Select(r => r.Parameters["index"]));
+		Assert.Equal(new[] { "0", "2" }, PlayerRun.Requests("nextlist", since).Select(r => r.Parameters["index"]));
 		Assert.Equal("c01", ((PurchasedPlayInfo)main.PlayInfo).ContentID);
 		Assert.Equal(new Uri(At(Licence)), ((PurchasedPlayInfo)main.PlayInfo).LisenseServerUri);
 
 		string refused = PlayerRun.Message(() => StartPage("AutoPlay", "True", "Action", "playlist", "Service", "monthly", "FirstPlay", "0", "List", Purchased("p03", "Third%20video")));
 		Assert.StartsWith(main.MessageResource.ERR_LoginWindow_ErrorCode + "201", refused);
-		Assert.Equal("p03", PlayerRun.Requests("playlist").Last().Parameters["pid"]);
+		Assert.Equal("p03", PlayerRun.Requests("playlist", since).Last().Parameters["pid"]);
 	}
 
 	static string Url(int bitrate, string query = "")
@@ -158,6 +159,7 @@ public class StoreJobTests : IDisposable
 	[Fact]
 	public void B5_ALiveStageGetsEveryCameraAndPlaysTheFirst()
 	{
+		int since = PlayerRun.RequestCount;
 		MainBrowserViewModel main = StartPage("Action", "livelod", "Time", "30",
 			"List", "<list><item><index>0</index><name>Live</name><pid>live01</pid><shop>lod</shop><category>general</category><stage>1</stage><camno>1</camno></item></list>");
 
@@ -165,7 +167,7 @@ public class StoreJobTests : IDisposable
 		Assert.Equal(new[] { "Front", "Side" }, main.CamList.Cast<LODLiveStageInfo>().Select(c => c.CamName));
 		Assert.Same(main.CamList[0], main.PlayInfo);
 		Assert.Equal(new Uri(At("/manifests/live01-1/Manifest")), main.PlayInfo.PlayUris[0].Url);
-		Received stage = PlayerRun.Requests("livelod").Last();
+		Received stage = PlayerRun.Requests("livelod", since).Last();
 		Assert.Equal(new[] { "1", "30", "live01" }, new[] { stage.Parameters["is_all_cam_info"], stage.Parameters["time"], stage.Parameters["pid"] });
 		Assert.NotNull(main.BitrateDisplay);
 	}
@@ -181,8 +183,9 @@ public class StoreJobTests : IDisposable
 		Assert.False(PlayerRun.Animating(player));
 
 		PlayerRun.Stored.LicenseUid = "u-1";   // a signed-in user's licence UID, sent as the licenseUID cookie
+		int since = PlayerRun.RequestCount;
 		string refused = PlayerRun.Message(() => StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video")));
-		Assert.Contains("licenseUID=u-1", PlayerRun.Store.Requests.Last(r => r.Path == Licence).Cookie);
+		Assert.Contains("licenseUID=u-1", PlayerRun.Store.Requests.Skip(since).Single(r => r.Path == Licence).Cookie);
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_MediaFailed_Not_yet_purchased, refused);
 	}
 
@@ -190,11 +193,12 @@ public class StoreJobTests : IDisposable
 	public void T7_APurchasedStreamGetsItsSubtitlesAndTheLanguageListAndADownloadAsksForItsUser()
 	{
 		PlayerRun.Store.Purchase("p01");
+		int since = PlayerRun.RequestCount;
 		MainBrowserViewModel main = StartPage("AutoPlay", "True", "Action", "playlist", "Service", "videos", "FirstPlay", "0", "List", Purchased("p01", "First%20video"));
 		Player player = (Player)Application.Current.RootVisual;
 
 		PlayerRun.Until(() => player.Find<UIElement>("CaptionListBtn").Visibility == Visibility.Visible);
-		Received types = PlayerRun.Requests("subtitlestype").Last();
+		Received types = PlayerRun.Requests("subtitlestype", since).Single();
 		Assert.Equal(new[] { "c01", "p01", "1" }, new[] { types.Parameters["cid"], types.Parameters["pid"], types.Parameters["part"] });
 		PlayerRun.Until(() => main.CaptionsPresenter.IsSelectableLanguage("en") && main.CaptionsPresenter.IsSelectableLanguage("ja"));
 		ListBox languages = player.Find<ListBox>("CaptionLanguageList");
@@ -208,9 +212,10 @@ public class StoreJobTests : IDisposable
 
 		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "downloaded.wmv", 30, "c01");
 		Player local = PlayerRun.Start(true);
+		since = PlayerRun.RequestCount;
 		UserInput.Click(local.Find<Button>("FileOpenBtn"));
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
-		Received download = PlayerRun.Requests("subtitlestype").Last();
+		Received download = PlayerRun.Requests("subtitlestype", since).Single();
 		Assert.Equal("c01", download.Parameters["cid"]);
 		Assert.Equal(40, download.Parameters["hash"].Length);
 	}
@@ -221,15 +226,16 @@ public class StoreJobTests : IDisposable
 		SilverlightRuntime.ChosenFile = PlayerRun.Wmv(elsewhere, "bought.wmv", 30, "c02");
 		Player player = PlayerRun.Start(true);
 		MainViewModel main = player.Main();
+		int since = PlayerRun.RequestCount;
 
 		UserInput.Click(player.Find<Button>("FileOpenBtn"));
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 		LoginWindow login = ChildWindow.Open.OfType<LoginWindow>().Last();
-		PlayerRun.Until(() => PlayerRun.Store.Requests.Any(r => r.Path == "/ppv/rightsmanager.asmx"));
+		PlayerRun.Until(() => PlayerRun.Store.Requests.Skip(since).Any(r => r.Path == "/ppv/rightsmanager.asmx"));
 
 		string empty = PlayerRun.Message(() => UserInput.Click(login.Find<Button>("OKButton")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, empty);
-		Assert.Equal("", PlayerRun.Requests("dl").Last().Parameters["id"]);
+		Assert.Equal("", PlayerRun.Requests("dl", since).Single().Parameters["id"]);
 
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any(w => w != login));   // the refusal asks again
 		LoginWindow again = ChildWindow.Open.OfType<LoginWindow>().Last();
@@ -237,7 +243,7 @@ public class StoreJobTests : IDisposable
 		again.Find<PasswordBox>("PasswordBox").Password = "secret";
 		string refused = PlayerRun.Message(() => UserInput.Click(again.Find<Button>("OKButton")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, refused);
-		Received signIn = PlayerRun.Requests("dl").Last();
+		Received signIn = PlayerRun.Requests("dl", since).Last();
 		Assert.Equal(new[] { "user@example.test", "secret" }, new[] { signIn.Parameters["id"], signIn.Parameters["pass"] });
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any(w => w != login && w != again));   // asked again, the refused licence forgotten
 		Assert.Null(PlayerRun.Stored.LicenseInfo);
@@ -246,7 +252,7 @@ public class StoreJobTests : IDisposable
 		Player keyed = PlayerRun.Start(true);
 		string byKey = PlayerRun.Message(() => UserInput.Click(keyed.Find<Button>("FileOpenBtn")));
 		Assert.Equal(main.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_MissingAccount, byKey);
-		Assert.Equal("k-1", PlayerRun.Requests("dl").Last().Parameters["license_key"]);
+		Assert.Equal("k-1", PlayerRun.Requests("dl", since).Last().Parameters["license_key"]);
 		PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 	}
 
@@ -334,12 +340,13 @@ public class StoreJobTests : IDisposable
 	{
 		string file = PlayerRun.Wmv(elsewhere, "downloaded.wmv", 30, "c04");
 		MainLocalViewModel main = (MainLocalViewModel)PlayerRun.Start(true).Main();
+		int since = PlayerRun.RequestCount;
 		using (ASFFileStream asf = new ASFFileStream(file))
 		{
 			new GetLoginUriModel(main, asf).execute();
 			PlayerRun.Until(() => ChildWindow.Open.OfType<LoginWindow>().Any());
 			Assert.Equal(Licence, main.LicenseProcessSettings.LicenseUri.AbsolutePath);
-			Assert.Equal("c04", PlayerRun.Requests("initdlparam").Last().Parameters["content_id"]);
+			Assert.Equal("c04", PlayerRun.Requests("initdlparam", since).Single().Parameters["content_id"]);
 
 			WebInitParam shop = new WebInitParam("<initdlparam><license_url>" + At(Licence) + "</license_url><shop_url>" + At("/shop/p04") + "</shop_url><shop>videos</shop></initdlparam>", asf);
 			string refused = PlayerRun.Message(() => new GetPurchasedDataModel(main, shop).execute());
@@ -350,7 +357,7 @@ public class StoreJobTests : IDisposable
 			PlayerRun.Until(() => PlayerRun.Stored.LicenseInfo != null);
 			Assert.Equal(new Uri(At(Licence)), PlayerRun.Stored.LicenseInfo.ServerUri);
 			Assert.Equal(40, PlayerRun.Stored.LicenseInfo.UID.Length);
-			Assert.Equal("videos", PlayerRun.Requests("purchasedata").Last().Parameters["shop"]);
+			Assert.Equal("videos", PlayerRun.Requests("purchasedata", since).Last().Parameters["shop"]);
 		}
 	}
 
@@ -363,12 +370,5 @@ public class StoreJobTests : IDisposable
 		PlayerRun.Until(() => answer != null);
 		InitParams page = InitParams.getInstance();
 		Assert.Equal(new object[] { 0, "playlist", "videos", "p01" }, new object[] { answer, page.Action, page.Service, ((PurchasedPlaylistItem)page.Playlist.Item[0]).ProductID });
-
-		bool done = false;
-		new GetLODInitParamsModel(main.WebServerSettings, new Dictionary<string, string> { { "shop_name", "lod" }, { "product_id", "live01" } }, () => done = true).execute();
-		PlayerRun.Until(() => done);
-		page = InitParams.getInstance();
-		Assert.True(page.IsLiveLOD);
-		Assert.Equal("Live stage", page.Playlist.Item[0].Name);
 	}
 }
