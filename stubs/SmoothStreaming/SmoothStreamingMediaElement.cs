@@ -157,19 +157,31 @@ namespace Microsoft.Web.Media.SmoothStreaming
         {
             if (ticket != opening) return;
             bool isProtected;
-            try { isProtected = IsProtected(stream); }
+            Uri licenseServerUri;
+            try { isProtected = IsProtected(stream, out licenseServerUri); }
             catch (Exception e) { Failed(new Exception("3001 AG_E_INVALID_FILE_FORMAT", e)); return; }
-            if (isProtected) AcquireLicense(ticket, LicenseServerOf(stream), () => ReadDuration(stream));
+            if (isProtected) AcquireLicense(ticket, licenseServerUri, () => ReadDuration(stream));
             else Opened(ticket, () => ReadDuration(stream));
         }
 
-        /// <summary>Whether the content is protected: a manifest with Protection, or an ASF header with a content encryption object.</summary>
-        private static bool IsProtected(Stream stream)
+        /// <summary>
+        /// Whether the content is protected: a manifest with Protection, or an ASF header with a content encryption
+        /// object; and the licence server that a manifest's PlayReady header names (none for an ASF file: WMDRM names
+        /// none to the acquirer).
+        /// </summary>
+        private static bool IsProtected(Stream stream, out Uri licenseServerUri)
         {
+            licenseServerUri = null;
             Dictionary<Guid, byte[]> asf = AsfObjects(stream);
             if (asf != null) return asf.ContainsKey(AsfContentEncryption);
             long start = stream.Position;
-            try { return XElement.Load(stream).Element("Protection") != null; }
+            try
+            {
+                XElement protection = XElement.Load(stream).Element("Protection");
+                if (protection == null) return false;
+                licenseServerUri = LicenseServerOf(protection.Element("ProtectionHeader"));
+                return true;
+            }
             finally { stream.Position = start; }
         }
 
@@ -197,25 +209,20 @@ namespace Microsoft.Web.Media.SmoothStreaming
         }
 
         /// <summary>
-        /// The licence server that a manifest's PlayReady header names: the LA_URL of the WRM header in its
-        /// PlayReady object (length, record count, then the record's type, length and UTF-16 text). Null for an
-        /// ASF file (WMDRM names none to the acquirer) or a header that names none.
+        /// The licence server that a PlayReady header names: the LA_URL of the WRM header in its PlayReady object
+        /// (length, record count, then the record's type, length and UTF-16 text). Null for a header that names none.
         /// </summary>
-        private static Uri LicenseServerOf(Stream stream)
+        private static Uri LicenseServerOf(XElement header)
         {
-            if (AsfObjects(stream) != null) return null;
-            long start = stream.Position;
+            if (header == null) return null;
             try
             {
-                XElement header = XElement.Load(stream).Descendants("ProtectionHeader").FirstOrDefault();
-                if (header == null) return null;
                 byte[] pro = Convert.FromBase64String(header.Value.Trim());
                 string wrm = Encoding.Unicode.GetString(pro, 10, BitConverter.ToUInt16(pro, 8));
                 XElement url = XElement.Parse(wrm).Descendants().FirstOrDefault(e => e.Name.LocalName == "LA_URL");
                 return url == null ? null : new Uri(url.Value.Trim());
             }
             catch (Exception) { return null; }
-            finally { stream.Position = start; }
         }
 
         /// <summary>Protected content opens once its licence acquirer has a licence; without one it fails.</summary>
