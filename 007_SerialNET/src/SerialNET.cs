@@ -413,6 +413,7 @@ namespace SerialNET
 		public Port()
 		{
 			m_dispatch_thread = new Thread(new ThreadStart(m_dispatch_func));
+			m_dispatch_thread.IsBackground = true;
 			m_dispatch_thread.Start();
 			m_noevents_read_timer = new System.Threading.Timer(new TimerCallback(m_read_timeout), null, -1, -1);
 		}
@@ -428,7 +429,10 @@ namespace SerialNET
 			if (!m_disposed)
 			{ 
 				// Stop com port if it is enabled
-				Enabled = false;
+				if (Enabled)
+				{
+					Enabled = false;
+				}
 
 				// clean up thread
 				m_stop_dispatch = true;
@@ -911,9 +915,9 @@ namespace SerialNET
 
 		public int Write(string Data)
 		{
+			m_check_port_enabled(true);
 			Monitor.Enter(m_write_lock);
 			int nbrWritten = 0;
-			m_check_port_enabled(true);
 
 			if (Data != null && Data.Length > 0)
 			{

@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Reflection;
 using System.Threading;
 using System.Windows.Forms;
 using Microsoft.Win32;
@@ -32,6 +33,8 @@ public class PortTests
 		using (Device device = new Device(3))
 		using (Port port = new Port())
 		{
+			// a port left undisposed does not keep the program from ending
+			Assert.True(((Thread)typeof(Port).GetField("m_dispatch_thread", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(port)).IsBackground);
 			port.ComPort = 4;
 			Assert.Equal("Port does not exist", Message(() => port.Enabled = true));
 
@@ -57,6 +60,9 @@ public class PortTests
 			port.Enabled = false;
 			Assert.False(port.Enabled);
 			Assert.Equal("Com port not enabled!", Message(() => port.Write("x")));
+			Thread writer = new Thread(() => { try { port.Write("x"); } catch (Exception) { } });
+			writer.Start();
+			Assert.True(writer.Join(3000)); // the refused write let go of the write lock
 			Assert.Equal("Com port not enabled!", Message(() => port.Read(1, 100)));
 
 			// closed, the port can be opened again
@@ -246,8 +252,8 @@ public class PortTests
 			port.ComPort = 1;
 			Assert.Equal("You need at least a SerialTools Standard License", Message(() => port.Enabled = true));
 			Assert.False(port.Enabled);
-			Device.SetLicensed(true); // closing a port checks the licence too
 			port.Dispose();
+			Device.SetLicensed(true);
 		}
 	}
 }
