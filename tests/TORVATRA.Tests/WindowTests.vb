@@ -129,6 +129,7 @@ Public Class WindowTests
             Assert.Equal("500 mSecs", rate("500", 0))
             Assert.Equal("3 mins", rate("3", 2))
             Assert.Equal("1 hrs", rate("1", 3))
+            Assert.Equal("1 secs", rate("abc", 1))
             Assert.Equal("2 secs", rate("2.5", 1))
             Assert.False(form.Panel1.Visible)
             form.Button2.PerformClick()

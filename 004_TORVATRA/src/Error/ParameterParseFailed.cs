@@ -27,6 +27,6 @@ namespace TORVATRA.Error
 
         public int ParameterNumber { get; private set; }
 
-        public CommonType Type { get { return CommonType.ArgumentParse; } }
+        public CommonType Type { get { return CommonType.ParameterParse; } }
     }
 }

@@ -752,7 +752,7 @@ Public Class form1
                     g.Dispose()
                     Dim e2 As Graphics = e.Graphics
                     e2.DrawImage(bmp, 0, 0)
-                    e2.Dispose()
+                    bmp.Dispose()
                 Else
                     ' With 200 or more readings, 200 entries are sampled at evenly spaced indexes
                     ' with a step of 1/200. For 1001 readings x 1 takes index 5 and x 200 takes
@@ -778,7 +778,7 @@ Public Class form1
                     Dim g As Graphics
                     g = Graphics.FromImage(bmp)
                     g.Clear(Color.Wheat)
-                    For x = 0 To points.Length - 2
+                    For x = 0 To points.Length - 1
                         g.FillEllipse(myBrush, points(x).X, points(x).Y, 1, 1)
                         If x > 0 Then
                             g.DrawLine(myPen, points(x - 1).X, points(x - 1).Y, points(x).X, points(x).Y)
@@ -791,7 +791,7 @@ Public Class form1
                     g.Dispose()
                     Dim e2 As Graphics = e.Graphics
                     e2.DrawImage(bmp, 0, 0)
-                    e2.Dispose()
+                    bmp.Dispose()
                 End If
 
 
@@ -857,8 +857,9 @@ Public Class form1
                                 thisValue = thisValue \ 2
                             End While
                             Label14.Text = ""
-                            If P2(1) = True Then Label14.Text = "V"
-                            If P2(2) = True Then Label14.Text = "A"
+                            If P2(0) = True Then Label14.Text = "m"
+                            If P2(1) = True Then Label14.Text &= "V"
+                            If P2(2) = True Then Label14.Text &= "A"
                             If P2(3) = True Then Label14.Text = "F"
                             If P2(4) = True Then Label14.Text = "M" & Label14.Text
                             If P2(5) = True Then Label14.Text = "K" & Label14.Text
@@ -1204,12 +1205,13 @@ Public Class form1
     End Sub
 
     ''' <summary>
-    ''' Converts the entered number and unit into Interval in milliseconds. Empty text counts as 1.
+    ''' Converts the entered number and unit into Interval in milliseconds. Empty or non-numeric
+    ''' text counts as 1.
     ''' Int truncates fractions, so 2.5 seconds gives 2000. The new value takes effect only at the
     ''' next Start, when Button2_Click copies it into the timer.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
-        If TextBox2.Text = "" Then TextBox2.Text = "1"
+        If Not IsNumeric(TextBox2.Text) Then TextBox2.Text = "1"
         Select Case ComboBox2.SelectedIndex
             Case 0
                 ' Values below 350 fall back to 350; for example, 200 gives 350 and 500 stays 500.
