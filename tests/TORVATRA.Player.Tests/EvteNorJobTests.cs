@@ -236,6 +236,10 @@ public class EvteNorJobTests : IDisposable
 		Assert.True(main.MediaElement.IsStopped);
 		Assert.Equal(Visibility.Visible, main.WelcomeWindowVisibility);
 		Assert.False(playPause.IsChecked);
+		int ticks = 0;
+		main.PropertyChanged += (s, e) => ticks += e.PropertyName == "PositionValue" ? 1 : 0;
+		PlayerRun.Pump(300);
+		Assert.Equal(0, ticks);   // no item's progress timer runs on once stopped
 	}
 
 	[Fact]
@@ -263,6 +267,13 @@ public class EvteNorJobTests : IDisposable
 		UserInput.MouseLeave(seekBar);
 		PlayerRun.Pump(200);
 		Assert.Equal(Visibility.Collapsed, player.Find<UIElement>("SeekTimerArea").Visibility);
+		UserInput.Click(player.Find<ToggleButton>("PlayPauseButton"));
+		UserInput.MouseEnter(seekBar, new Point(30, 0));
+		PlayerRun.Pump(200);
+		Assert.Equal(Visibility.Visible, player.Find<UIElement>("SeekTimerArea").Visibility);   // paused, with no progress ticks
+		Assert.Equal("00:00:06", player.Find<TextBlock>("SeekTimeText").Text);
+		UserInput.MouseLeave(seekBar);
+		UserInput.Click(player.Find<ToggleButton>("PlayPauseButton"));
 
 		seekBar.Value = seekBar.Maximum;
 		UserInput.MouseLeftButtonDown(seekBar, new Point(100, 0));

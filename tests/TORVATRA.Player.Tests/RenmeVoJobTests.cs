@@ -5,6 +5,7 @@ using System.Linq;
 using System.Net;
 using System.Reflection;
 using System.Text;
+using System.Xml.Linq;
 using System.Windows;
 using System.Windows.Controls;
 using Microsoft.Web.Media.SmoothStreaming;
@@ -72,10 +73,16 @@ public class RenmeVoJobTests : IDisposable
 		Directory.CreateDirectory(manifests);
 		File.WriteAllText(Path.Combine(manifests, "Manifest"), "<SmoothStreamingMedia TimeScale=\"10000000\" Duration=\"36000000000\"><Protection><ProtectionHeader>PlayReady</ProtectionHeader></Protection></SmoothStreamingMedia>");
 		File.Copy(Path.Combine(PlayerRun.Root(), "stubs", "StoreServer", "data", "manifests", "p01", "Manifest"), Path.Combine(manifests, "Named"));
+		XElement gone = XElement.Load(Path.Combine(manifests, "Named"));   // its header names a server that no one answers at
+		XElement header = gone.Descendants("ProtectionHeader").Single();
+		string named = "http://mediarights.videostore.example/playready/rightsmanager.asmx";
+		header.Value = Convert.ToBase64String(Encoding.Unicode.GetBytes(Encoding.Unicode.GetString(Convert.FromBase64String(header.Value.Trim())).Replace(named, "http://127.0.0.1:1/".PadRight(named.Length, 'x'))));
+		gone.Save(Path.Combine(manifests, "Gone"));
 		string cam = "<cam no=\"1\" name=\"Front\" cid=\"{0}\"><url>/manifests/{1}?u=1</url><url>/manifests/{1}?u=2</url></cam>";
 		File.WriteAllText(Path.Combine(elsewhere, "catalogue.xml"), "<catalogue isdev=\"yes\" license=\"/playready/rightsmanager.asmx\" page=\"2\">"
 			+ "<stage pid=\"trial\" shop=\"lod\" name=\"Trial\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "ske48trial00", "Manifest") + "</stage>"
-			+ "<stage pid=\"paid\" shop=\"lod\" name=\"Paid\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "lp01", "Named") + "</stage></catalogue>");
+			+ "<stage pid=\"paid\" shop=\"lod\" name=\"Paid\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "lp01", "Named") + "</stage>"
+			+ "<stage pid=\"gone\" shop=\"lod\" name=\"Gone\" min_rate=\"300\" max_rate=\"1500\">" + string.Format(cam, "lp02", "Gone") + "</stage></catalogue>");
 		return new Store(elsewhere);
 	}
 
@@ -98,6 +105,8 @@ public class RenmeVoJobTests : IDisposable
 			PlayerRun.Until(() => paid.Find<UIElement>("error_login").Visibility == Visibility.Visible);
 			Assert.Equal("mediarights.videostore.example", store.Requests.Single(r => r.Path == "/playready/rightsmanager.asmx").Host);   // the server that its header names
 			Assert.Equal(shown, MessageBox.Shown.Count);
+
+			Assert.StartsWith("Http Request failed.Message=", PlayerRun.Message(() => Start("gone")));   // a licence server that can't be reached
 		}
 		finally
 		{

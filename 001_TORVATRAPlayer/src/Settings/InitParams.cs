@@ -116,7 +116,7 @@ namespace TORVATRA.Player.Settings
 				this.FirstPlay = this.parseIntParam(initParams, "FirstPlay", 6, IsPlayPurchased);
 				// FirstPlay must be a valid index into the playlist: 3 items allow 0 to 2.
 				this.FirstPlay = this.FirstPlay == -1 ? 0 : this.FirstPlay;
-				if (this.Playlist.Item.Count <= FirstPlay)
+				if (this.Playlist.Item.Count <= FirstPlay || FirstPlay < 0)
 				{
 					throw new ParameterException("FirstPlay", 6, _errorType, CommonType.PARSE_MISTYPE, FirstPlay);
 				}

@@ -111,11 +111,12 @@ namespace TORVATRA.Player.Silverlight.EvteNor
                 log.Error("初期化に失敗しました", ex);
                 if (ex.Added0 != null) log.Error("値1 : " + ex.Added0);
                 if (ex.Added1 != null) log.Error("値2 : " + ex.Added1);
-                Application.Current.MainWindow.Close();
+                if (Application.Current.IsRunningOutOfBrowser) Application.Current.MainWindow.Close();
             }
             catch (Exception ex)
             {
-                Application.Current.MainWindow.Close();
+                log.Error("初期化に失敗しました", ex);
+                if (Application.Current.IsRunningOutOfBrowser) Application.Current.MainWindow.Close();
             }
         }
 
@@ -182,7 +183,7 @@ namespace TORVATRA.Player.Silverlight.EvteNor
             // エラー画面
             try
             {
-                if (MainWindow != null)
+                if (IsRunningOutOfBrowser && MainWindow != null)
                 {
                     MainWindow.Dispatcher.BeginInvoke(delegate
                     {

@@ -96,16 +96,16 @@ namespace TORVATRA.Player.Silverlight.RenmeVo
                 {
                     log.Error("値2 : " + ex.Added1.ToString());
                 }
-                // Closing the main window after the message means the user never gets a
-                // half-initialised player.
-                Application.Current.MainWindow.Close();
+                // Closing the main window (out of browser, where there is one) after the message
+                // means the user never gets a half-initialised player.
+                if (Application.Current.IsRunningOutOfBrowser) Application.Current.MainWindow.Close();
             }
             catch (Exception ex)
             {
                 // A non-CommonError has no user-facing message, so the raw message and stack trace
                 // are shown instead.
                 MessageBox.Show(ex.Message + ex.StackTrace);
-                Application.Current.MainWindow.Close();
+                if (Application.Current.IsRunningOutOfBrowser) Application.Current.MainWindow.Close();
             }
         }
 

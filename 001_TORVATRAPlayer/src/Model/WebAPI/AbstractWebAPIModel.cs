@@ -178,16 +178,17 @@ namespace TORVATRA.Player.Model.WebAPI
 
         /// <summary>
         /// 失敗時のレスポンス処理を実装します。
-        /// 文字列が空であれば空のログを出し
+        /// 文字列が空であれば空のログを出して空の文字列でFailedを呼び
         /// そうでなければレスポンスの文字列をログに出してFailedを呼びます。
         /// </summary>
         /// <param name="response">Serverからのレスポンス</param>
         protected void FailedImpl(string response)
         {
-            // A blank failure response is only logged; Failed is not called.
+            // A blank failure response is logged and reported as a failure with no error code.
             if (string.IsNullOrWhiteSpace(response))
             {
                 log.Error(this.WebAPIName + "失敗(Failed レスポンス空)");
+                this.Failed("");
                 return;
             }
             log.Error(this.WebAPIName + "失敗 response=" + response);

@@ -145,6 +145,7 @@ namespace TORVATRA.Player.Model.WebAPI
             if (string.IsNullOrWhiteSpace(response))
             {
                 log.Error(WebAPIName + "失敗(Failed レスポンス空)");
+                Failed("", -1);
                 return;
             }
             log.Error(WebAPIName + "失敗 response=" + response);

@@ -123,7 +123,8 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
             {
                 MediaElement.Position = resume;
                 // One second later the position is checked again, because the first seek may not
-                // take effect.
+                // take effect. A timer from an earlier Play stops first.
+                if (_positionResume != null) _positionResume.Stop();
                 _positionResume = new DispatcherTimer();
                 _positionResume.Interval = TimeSpan.FromSeconds(1);
                 _positionResume.Tick += PositionResumeTick;

@@ -225,7 +225,8 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
             log.Debug("メディアオープン処理開始");
 
 			// The timer exists only from first open onward and refreshes position and time
-			// displays every 50 ms.
+			// displays every 50 ms. The previous item's timer stops before a new one is made.
+			if (_progressTimer != null) _progressTimer.Stop();
 			_progressTimer = new DispatcherTimer();
 			_progressTimer.Interval = TimeSpan.FromMilliseconds(50);
 			_progressTimer.Tick += new EventHandler(Update);

@@ -111,7 +111,19 @@ namespace TORVATRA.Player.Silverlight.Model
             var request = ar.AsyncState as HttpWebRequest;
             // The content type set earlier is replaced with text/xml before the body is written.
             request.ContentType = "text/xml";
-            Stream requestStream = request.EndGetRequestStream(ar);
+            Stream requestStream;
+            try
+            {
+                requestStream = request.EndGetRequestStream(ar);
+            }
+            catch (Exception er)
+            {
+                // A server that can't be reached is reported as the response's other failures are.
+                var sErrMsg = string.Format(@"Http Request failed.Message={0}", er.Message);
+                _mainViewModel.ShowErrorMessage(sErrMsg, true, new CommonError(sErrMsg, _errorType, CommonType.PMM_ERR_HTTP));
+                this.CancelAsync();
+                return;
+            }
             StreamWriter writer = new StreamWriter(requestStream, Encoding.UTF8);
             writer.Write(_challengeString);
             // Closing the writer ends the request body. The response is requested only afterwards.
@@ -133,10 +145,10 @@ namespace TORVATRA.Player.Silverlight.Model
             {
                 response = request.EndGetResponse(ar);
             }
-            catch (WebException e)
+            catch (WebException e) when (e.Response != null)
 			{
                 // For an HTTP error, the message carries the response status code, and acquisition
-                // is cancelled.
+                // is cancelled. A failure without a response is handled below.
                 var resp = (HttpWebResponse)e.Response;
 				_mainViewModel.ShowErrorMessage(_mainViewModel.MessageResource.ERR_LoginWindow_MissingLicenseServerURI_OR_UID, true, new CommonError(@"LicenseServer Network Error", _errorType, (int)resp.StatusCode));
 				this.CancelAsync();
@@ -174,9 +186,8 @@ namespace TORVATRA.Player.Silverlight.Model
 						var exceptionMessage = xreader.ReadInnerXml();
 						int offset = 0;
 						offset = exceptionMessage.IndexOf("<CustomData>");
-						// This requires the CustomData tag to appear after the start of the inner
-						// XML. For example, "x<CustomData>42</CustomData>" gives errorCode "42".
-						if (offset > 0)
+						// For example, "x<CustomData>42</CustomData>" gives errorCode "42".
+						if (offset >= 0)
 						{
 							offset += "<CustomData>".Length;
 							errorCode = exceptionMessage.Substring(offset, exceptionMessage.IndexOf("</CustomData>") - offset);

@@ -51,6 +51,7 @@ namespace TORVATRA.Player.Silverlight.Settings
                 // used on any later call.
                 if (info == null) { return; }
                 XElement node = XElement.Load(info.Stream);
+                info.Stream.Dispose();
 
                 if(node == null){ return; }
 

@@ -369,9 +369,8 @@ namespace TORVATRA.Player.Silverlight.Settings {
         set
         {
             if (_settings == null) return;
-            // The setter truncates rather than rounds, so 0.999 is stored as 99 and reads back as
-            // 0.99.
-            _settings["Volume"] = (int)(value * 100.0);
+            // The setter rounds to whole percent, so 0.29 is stored as 29 and 0.999 as 100.
+            _settings["Volume"] = (int)Math.Round(value * 100.0);
         }
     }
 

@@ -41,21 +41,22 @@ namespace TORVATRA.Player.Silverlight.Settings{
 			bool isOSX = System.Environment.OSVersion.Platform == PlatformID.MacOSX;
 
 			SilverlightHost host = Application.Current.Host;
-			Query = HttpUtility.UrlDecode(host.Source.Query);
+			Query = host.Source.Query;
 			int index0 = Query.IndexOf("dir=");
 			if(index0 != -1)
 			{
-				// The value runs from "dir=" up to the next "&". It is read from the already
-				// decoded query, so an "&" inside the path cuts it short.
+				// The value runs from "dir=" up to the next "&" and is decoded after that, so an
+				// encoded "&" inside the path stays in it.
 				CurrentPath = Query.Substring(index0 + 4);
 				int index1 = CurrentPath.IndexOf('&');
 				if(index1 != -1)
 				{
 					CurrentPath = CurrentPath.Substring(0, index1);
 				}
+				CurrentPath = HttpUtility.UrlDecode(CurrentPath);
 				// A trailing separator is added so callers can simply append a file name. An empty
-				// "dir=" value would make this index -1.
-				if(CurrentPath[CurrentPath.Length - 1] != '/' && CurrentPath[CurrentPath.Length - 1] != '\\')
+				// "dir=" value is left empty.
+				if(CurrentPath.Length > 0 && CurrentPath[CurrentPath.Length - 1] != '/' && CurrentPath[CurrentPath.Length - 1] != '\\')
 				{
 					CurrentPath += isOSX ? '/' : '\\';
 				}
@@ -69,6 +70,7 @@ namespace TORVATRA.Player.Silverlight.Settings{
 				{
 					FileName = FileName.Substring(0, index3);
 				}
+				FileName = HttpUtility.UrlDecode(FileName);
 			}
 
 			// A dir taken from the query wins over the Mac path file.

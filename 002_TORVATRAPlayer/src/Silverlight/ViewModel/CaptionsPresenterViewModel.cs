@@ -513,8 +513,8 @@ namespace TORVATRA.Player.Silverlight.ViewModel
             {
                 // Each language starts with a null entry, meaning announced but not yet loaded.
                 // Selecting it then shows an empty caption region until SetTrackWebVTT fills it
-                // in.
-                foreach (var type in typelist)
+                // in. A track already loaded from the offline cache is kept.
+                foreach (var type in typelist.Where(type => !_tracks.ContainsKey(type)))
                     _tracks[type] = null;
 
                 // A saved choice that this item does not offer falls back to DefaultLanguage, but

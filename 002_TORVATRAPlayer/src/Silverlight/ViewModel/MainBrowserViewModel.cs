@@ -229,7 +229,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
                     // URLパラメーターrateの所在はセッションAPI等で所定どおりの位置でなく
                     // レスポンスデータ中にも適切なフィールドが無いため
                     // 先頭の出現位置を参照し得たことによりアドレスバー入力値とするスパゲティ仕様。
-                    var mediaSource = spu.Url.GetComponents(UriComponents.Query, UriFormat.Unescaped);
+                    var mediaSource = pu.Url.GetComponents(UriComponents.Query, UriFormat.Unescaped);
                     // The query is lower-cased before matching, so "RATE=AUTO" and "rate=auto"
                     // give the same result. A repeated key makes ToDictionary throw.
                     var query = Regex.Matches(mediaSource.ToLower(), @"(?<key>[^&=]*)=(?<value>[^&]*)", RegexOptions.Singleline | RegexOptions.ExplicitCapture)

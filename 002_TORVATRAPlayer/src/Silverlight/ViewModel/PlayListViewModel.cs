@@ -158,7 +158,7 @@ namespace TORVATRA.Player.Silverlight.ViewModel
                 return;
             }
 
-            if (PlayList == null)
+            if (PlayList == null || _listBox == null)
             {
                 return;
             }

@@ -182,7 +182,8 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
         private void PrevChapterButton(object sender)
         {
             // info is not checked for null here; the command is reached only through the
-            // CanExecute check, which allows it whenever media is playing or paused.
+            // CanExecute check, which allows it only for local media with chapters that is playing
+            // or paused.
             LocalPlayInfo info = _mainViewModel.PlayInfo as LocalPlayInfo;
             // Looks 2 s behind the position so that pressing shortly after a chapter start jumps
             // to the chapter before it instead of restarting the same one.
@@ -195,7 +196,8 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
         private bool CanPrevChapterButton(object o)
         {
             if (_mainViewModel.MediaElement == null || (!_mainViewModel.MediaElement.IsPlaying && !_mainViewModel.MediaElement.IsPaused)) return false;
-            return true;
+            LocalPlayInfo info = _mainViewModel.PlayInfo as LocalPlayInfo;
+            return info != null && info.Chapter != null;
         }
 		/// <summary>前のチャプターボタン</summary>
 		public Command PrevChapterButtonCommand { get; private set; }

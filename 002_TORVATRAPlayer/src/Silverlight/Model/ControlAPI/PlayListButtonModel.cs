@@ -16,7 +16,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		/// <summary>
 		/// ログ
 		/// </summary>
-		private static Logger log = new Logger(typeof(SettingButtonModel));
+		private static Logger log = new Logger(typeof(PlayListButtonModel));
 
 		/// <summary>
 		/// プロセス分類

@@ -14,7 +14,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 	/// シークタイム表示を担当
 	/// </summary>
 	/// <since>16.0</since>
-	public class SeekTimeDisplayModel
+	public class SeekTimeDisplayModel : ViewModelBase
 	{
 		#region メンバーフィールド
 		/// <summary>
@@ -49,6 +49,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 			set
 			{
 				_seekTime = value;
+				RaisePropertyChanged("SeekTime");
 			}
 		}
 
@@ -64,6 +65,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 			set
 			{
 				_SeekTimerAreaVisibility = value;
+				RaisePropertyChanged("SeekTimerAreaVisibility");
 			}
 		}
 		#endregion

@@ -31,6 +31,8 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
         private IDictionary<string, string> _parameter;
         /// <summary>MainView用ViewModel</summary>
         private MainViewModel _mainViewModel;
+        /// <summary>公演情報を取得するプレイリスト項目</summary>
+        private LODLivePlaylistItem _item;
 
         #endregion
 
@@ -57,6 +59,7 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                     throw new ParameterException("LODLivePlaylistItem", 1, _errorType, CommonType.TransitionFailureOfType, null);
                 }
             }
+            this._item = item;
             this._parameter = item.getLODLiveStageInfoRequestParameter();
             this._parameter["is_all_cam_info"] = "1";
         }
@@ -102,10 +105,10 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                               select code;
                 foreach (var camInfo in content)
                 {
-                    newCam = new LODLiveStageInfo(this._mainViewModel.SelectedPlaylistItem, camInfo);
+                    newCam = new LODLiveStageInfo(this._item, camInfo);
                     this._mainViewModel.CamList.Add(newCam);
                 }
-                this._mainViewModel.SelectedPlaylistItem.PlayInfo = this._mainViewModel.CamList[0];
+                this._item.PlayInfo = this._mainViewModel.CamList[0];
                 this._mainViewModel.PlayInfo = this._mainViewModel.CamList[0];
             }
             catch (CommonError commonErr)

@@ -290,7 +290,7 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                 string idToken = (string)jsonBody["id_token"];
 
                 string[] idTokenList = idToken.Split('.');
-                string payload = idTokenList[1];
+                string payload = idTokenList[1].Replace('-', '+').Replace('_', '/');
                 if ((payload.Length % 4) > 0)
                 {
                     payload += "===".Substring(0, (4 - payload.Length % 4));
@@ -366,7 +366,7 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
 
 			if (errorMsg != null)
 			{
-				_failedOpenApiAction(errorMsg, 0);
+				_failedOpenApiAction(errorMsg, -1);
 			}
             else if (response != null && response.StatusCode == HttpStatusCode.OK)
             {
@@ -374,7 +374,15 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                 String res = streamReader.ReadToEnd();
                 streamReader.Dispose();
 
-                _successOpenApiAction(res);
+                try
+                {
+                    _successOpenApiAction(res);
+                }
+                catch (Exception e)
+                {
+                    log.Error("OpenAPI パースエラー", e);
+                    _onFailedMessage(_mainViewModel.MessageResource.ERR_LoginWindow_ErrorCode, 0, new CommonError("OpenAPI", e, _errorType, CommonType.XMLPARSE));
+                }
             }
             else
             {

@@ -115,7 +115,7 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
             {
                 log.Error(WebAPIName + "解析失敗", expA);
                 log.Error(response);
-                this._mainViewModel.ShowErrorMessage(this._mainViewModel.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_License_Communication_Error, true, new CommonError("Success Method Exception.", expA, _errorType, CommonType.RetryCountOver, response, expA.Message));
+                this._mainViewModel.ShowErrorMessage(this._mainViewModel.MessageResource.Err_PlayerContenerIF_DL_ResultPostDL_License_Communication_Error, true, new CommonError("Success Method Exception.", expA, _errorType, CommonType.XMLParseError, response, expA.Message));
             }
             catch (Exception expB)
             {

@@ -133,13 +133,14 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
 
         /// <summary>
         /// Fetches the file as text on a background callback; any error, including a non-success
-        /// status, yields null to the callback.
+        /// status, yields null to the callback, unless the callback itself failed on the text.
         /// </summary>
         private static void Download(Uri uri, Action<string> onDownloaded)
         {
             HttpWebRequest request = HttpWebRequest.CreateHttp(uri);
             request.BeginGetResponse(delegate(IAsyncResult ar)
             {
+                string result = null;
                 try
                 {
                     // The request is passed as the async state so the callback can end the same
@@ -147,13 +148,13 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
                     HttpWebResponse response = (HttpWebResponse)((ar.AsyncState as HttpWebRequest).EndGetResponse(ar));
                     using (StreamReader sr = new StreamReader(response.GetResponseStream()))
                     {
-                        string result = sr.ReadToEnd();
+                        result = sr.ReadToEnd();
                         if (onDownloaded != null) { onDownloaded(result); }
                     }
                 }
                 catch
                 {
-                    if (onDownloaded != null) { onDownloaded(null); }
+                    if (onDownloaded != null && result == null) { onDownloaded(null); }
                 }
             }, request);
 
