@@ -106,6 +106,8 @@ public class EvteNorJobTests : IDisposable
 			Player player = PlayerRun.Start(true);
 			PlayerRun.Until(() => PlayerRun.Playing(player.Main()));
 			Assert.Equal("passed", player.Main().Media.Title);
+			SilverlightRuntime.Source = new Uri("http://localhost/ClientBin/Player.xap?dir=&file=passed.wmv");
+			Assert.Equal("", ((LocalFileAssociationSettings)Activator.CreateInstance(typeof(LocalFileAssociationSettings), true)).CurrentPath);   // an empty dir stays empty
 		}
 		finally
 		{
