@@ -98,6 +98,7 @@ public class EvteNorJobTests : IDisposable
 	{
 		PlayerRun.Wmv(elsewhere, "passed.wmv", 5);
 		SilverlightRuntime.Source = new Uri("http://localhost/ClientBin/Player.xap?dir=" + elsewhere + "&file=passed.wmv");
+		new Application();   // the settings type reads the current application when it is first used
 		FieldInfo instance = typeof(LocalFileAssociationSettings).GetField("_instance", BindingFlags.NonPublic | BindingFlags.Static);
 		try
 		{
