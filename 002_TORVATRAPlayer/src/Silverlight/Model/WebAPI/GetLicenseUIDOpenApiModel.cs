@@ -325,7 +325,17 @@ namespace TORVATRA.Player.Silverlight.Model.WebAPI
         private void GetRequestStreamCallback(IAsyncResult asynchronousResult)
 		{
 			HttpWebRequest request = (HttpWebRequest)asynchronousResult.AsyncState;
-			Stream postStream = request.EndGetRequestStream(asynchronousResult);
+			Stream postStream;
+			try
+			{
+				postStream = request.EndGetRequestStream(asynchronousResult);
+			}
+			catch (Exception e)
+			{
+				// A server that can't be reached fails as an unanswered response does.
+				_failedOpenApiAction(string.Format("Http Request failed.Message={0}", e.Message), -1);
+				return;
+			}
 
 			var test_string=_parameterText;
             byte[] byteArray = ByteConvertUtil.ConvertStringToByte(test_string);
