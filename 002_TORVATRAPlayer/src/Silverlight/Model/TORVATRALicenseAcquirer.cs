@@ -119,9 +119,7 @@ namespace TORVATRA.Player.Silverlight.Model
             catch (Exception er)
             {
                 // A server that can't be reached is reported as the response's other failures are.
-                var sErrMsg = string.Format(@"Http Request failed.Message={0}", er.Message);
-                _mainViewModel.ShowErrorMessage(sErrMsg, true, new CommonError(sErrMsg, _errorType, CommonType.PMM_ERR_HTTP));
-                this.CancelAsync();
+                HttpRequestFailed(er);
                 return;
             }
             StreamWriter writer = new StreamWriter(requestStream, Encoding.UTF8);
@@ -156,12 +154,7 @@ namespace TORVATRA.Player.Silverlight.Model
             }
             catch (Exception er)
             {
-				// エラーメッセージ出力
-				var sErrMsg = string.Format(@"Http Request failed.Message={0}", er.Message);
-				// Any other failure is reported with its exception message, and acquisition is
-				// cancelled.
-				_mainViewModel.ShowErrorMessage(sErrMsg, true, new CommonError(sErrMsg, _errorType, CommonType.PMM_ERR_HTTP));
-				this.CancelAsync();
+				HttpRequestFailed(er);
                 return;
             }
 			try
@@ -205,6 +198,18 @@ namespace TORVATRA.Player.Silverlight.Model
 				_mainViewModel.ShowErrorMessage(sErrMessage, true, new CommonError(@"XML Error",e, _errorType, CommonType.PMM_ERR_XML));
 				this.CancelAsync();
             }            
+        }
+
+        /// <summary>
+        /// Any other request failure is reported with its exception message, and acquisition is
+        /// cancelled.
+        /// </summary>
+        private void HttpRequestFailed(Exception er)
+        {
+            // エラーメッセージ出力
+            var sErrMsg = string.Format(@"Http Request failed.Message={0}", er.Message);
+            _mainViewModel.ShowErrorMessage(sErrMsg, true, new CommonError(sErrMsg, _errorType, CommonType.PMM_ERR_HTTP));
+            this.CancelAsync();
         }
 
         /// <summary>
