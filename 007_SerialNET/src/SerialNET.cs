@@ -767,7 +767,7 @@ namespace SerialNET
 						IntPtr.Zero); // null template
 					
 					// Win32.CreateFile failed, throw exception.
-					if ((IntPtr) m_handle == Win32.INVALID_HANDLE_VALUE)
+					if (m_handle == Win32.INVALID_HANDLE_VALUE)
 					{
 						m_handle = IntPtr.Zero;
 						int err = Win32.GetLastError();
@@ -1075,7 +1075,7 @@ namespace SerialNET
 		private void m_dispatch_func()
 		{
 			CallbackWrapper data = null;
-			int num;
+			int count;
 			bool responding = true;
 
 			while (responding)
@@ -1089,9 +1089,9 @@ namespace SerialNET
 				else
 				{
 					Monitor.Enter(m_lock);
-					num = m_dispatch_list.Count;
+					count = m_dispatch_list.Count;
 
-					while (num > 0)
+					while (count > 0)
 					{
 						data = (CallbackWrapper)m_dispatch_list[0];
 						m_dispatch_list.Remove(data);
@@ -1108,7 +1108,7 @@ namespace SerialNET
 						}
 
 						Monitor.Enter(m_lock);
-						num = m_dispatch_list.Count;
+						count = m_dispatch_list.Count;
 					}
 
 					Monitor.Exit(m_lock);
@@ -1172,7 +1172,7 @@ namespace SerialNET
 			{
 				return;
 			}
-			int num;
+			int countdown;
 
 			Monitor.Enter(m_lock);
 			if (m_countdown <= 0)
@@ -1181,13 +1181,12 @@ namespace SerialNET
 				return;
 			}
 			m_countdown -= SERIAL_TIMEOUT;
-			num = m_countdown;
+			countdown = m_countdown;
 			Monitor.Exit(m_lock);
 
-			if (num <= 0)
+			if (countdown <= 0)
 			{
 				CallbackWrapper wrapper = new CallbackWrapper(this);
-				wrapper = new CallbackWrapper(this);
 				wrapper.DoOnRead = true;
 				wrapper.StringData = null;
 				m_marshal_event(wrapper);
