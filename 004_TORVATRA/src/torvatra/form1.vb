@@ -729,9 +729,7 @@ Public Class form1
                         ' With fewer than 200 readings, the points are spread across the full
                         ' width. For 5 readings x is 1, 50, 100, 150, 200.
                         tmp = x / (DataList.Count - 1)
-                        Dim ttt As Double
-                        ttt = 200 * tmp
-                        xx = Math.Round(ttt)
+                        xx = Math.Round(200 * tmp)
                         points(x) = New Point(xx, yy)
                     Next
                     Dim bmp As Bitmap
@@ -750,8 +748,7 @@ Public Class form1
                     myBrush.Dispose()
                     myPen.Dispose()
                     g.Dispose()
-                    Dim e2 As Graphics = e.Graphics
-                    e2.DrawImage(bmp, 0, 0)
+                    e.Graphics.DrawImage(bmp, 0, 0)
                     bmp.Dispose()
                 Else
                     ' With 200 or more readings, 200 entries are sampled at evenly spaced indexes
@@ -789,8 +786,7 @@ Public Class form1
                     myBrush.Dispose()
                     myPen.Dispose()
                     g.Dispose()
-                    Dim e2 As Graphics = e.Graphics
-                    e2.DrawImage(bmp, 0, 0)
+                    e.Graphics.DrawImage(bmp, 0, 0)
                     bmp.Dispose()
                 End If
 
