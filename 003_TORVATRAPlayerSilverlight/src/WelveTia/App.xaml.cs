@@ -75,10 +75,10 @@ namespace TORVATRA.Player.Silverlight.WelveTia
                     {
                         try
                         {
-                            Application.Current.MainWindow.Width = (double)width;
-                            Application.Current.MainWindow.Height = (double)height;
+                            Application.Current.MainWindow.Width = width;
+                            Application.Current.MainWindow.Height = height;
                         }
-                        catch (Exception err)
+                        catch (Exception)
                         {
                         }
                     }
@@ -178,7 +178,7 @@ namespace TORVATRA.Player.Silverlight.WelveTia
                                 MessageBox.Show( outputMessage + cerr.DisplayMessage );
                             }
                         }
-                        catch (Exception err) {
+                        catch (Exception) {
 
                         }
                     });
@@ -189,10 +189,10 @@ namespace TORVATRA.Player.Silverlight.WelveTia
                     {
                         MessageBox.Show(e.ExceptionObject.Message);
                     }
-                    catch (Exception err) { }
+                    catch (Exception) { }
                 }
             }
-            catch (Exception err) { }
+            catch (Exception) { }
         }
 
         /// <summary>

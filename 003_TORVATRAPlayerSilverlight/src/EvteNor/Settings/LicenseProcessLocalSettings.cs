@@ -48,11 +48,11 @@ namespace TORVATRA.Player.Silverlight.EvteNor.Settings
             }
             set
             {
-                bool flag = this.PlayInfo != null && this.PlayInfo == value;
+                bool samePlayInfo = this.PlayInfo != null && this.PlayInfo == value;
 
                 base.PlayInfo = value;
 
-                if (!flag)
+                if (!samePlayInfo)
                 {
                     log.Debug("リトライ処理値クリア");
                     _retryCount = 0;
