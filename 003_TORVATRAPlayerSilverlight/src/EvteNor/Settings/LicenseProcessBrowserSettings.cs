@@ -46,11 +46,11 @@ namespace TORVATRA.Player.Silverlight.EvteNor.Settings
             }
             set
             {
-                bool samePlayInfo = this.PlayInfo != null && this.PlayInfo == value;
+                bool isEqualsOldValue = this.PlayInfo != null && this.PlayInfo == value;
 
                 base.PlayInfo = value;
 
-                if (!samePlayInfo)
+                if (!isEqualsOldValue)
                 {
                     log.Debug("リトライ処理値クリア");
                     _reTrying = false;
