@@ -58,7 +58,7 @@ namespace TORVATRA.Player.Silverlight.EvteNor
             AssemblyName assemblyName = new AssemblyName(Assembly.GetExecutingAssembly().FullName);
             Version version = assemblyName.Version;
             ServiceCode.Initialize(ServiceCode.AppType.TORVATRA_Silverlight,
-                                    Application.Current.IsRunningOutOfBrowser == true ? ServiceCode.RunType.Local_SL : ServiceCode.RunType.Browser_SL,
+                                    Application.Current.IsRunningOutOfBrowser ? ServiceCode.RunType.Local_SL : ServiceCode.RunType.Browser_SL,
                                     ServiceCode.ServiceType.Normal, ServiceCode.Language.JP, version.ToString());
             // Culture固定の設定
             CultureSettings cultureSettings = new CultureSettings(null);
