@@ -48,12 +48,12 @@ namespace TORVATRA.Player.Silverlight.RenmeVo
             StringConvertUtil.UrlDecode = HttpUtility.UrlDecode;
 
             //サービス情報を初期化
-            string version = Assembly.GetExecutingAssembly().FullName;
-            AssemblyName an = new AssemblyName(version);
-            string av = an.Version.ToString();
+            string fullName = Assembly.GetExecutingAssembly().FullName;
+            AssemblyName assemblyName = new AssemblyName(fullName);
+            string version = assemblyName.Version.ToString();
             // Service type, run type and language are fixed here, and later code that switches on
             // ServiceCode (for example the protocol file path) depends on them.
-            ServiceCode.Initialize(ServiceCode.AppType.SlSingle, ServiceCode.RunType.Trial, ServiceCode.ServiceType.RenmeVo, ServiceCode.Language.Japanese, av);
+            ServiceCode.Initialize(ServiceCode.AppType.SlSingle, ServiceCode.RunType.Trial, ServiceCode.ServiceType.RenmeVo, ServiceCode.Language.Japanese, version);
 
             // The culture is set before InitializeComponent so that resources loaded with the XAML
             // pick up Japanese.

@@ -53,7 +53,7 @@ namespace TORVATRA.Player.Silverlight.EvteNor.MediaElement
             log.Error(match.Success ? "true" : "false");
             // Analytics is set up only for URLs that match the live channel pattern. Other URLs go
             // straight to the base call.
-            if (match.Success == true)
+            if (match.Success)
             {
                 string chanelName = match.Groups[1].Value.ToUpper();  // AKB/SKE/NMB/HKT
                 // Get a configuration file reference

@@ -210,7 +210,7 @@ namespace TORVATRA.Player.Silverlight.RenmeVo.Model
                 // Free applies only when the value is exactly "1" after trimming. A missing key or
                 // any other value leaves it false.
                 IsFree = false;
-                if (_parameters.ContainsKey("free") && "1" == _parameters["free"].ToString().Trim())
+                if (_parameters.ContainsKey("free") && "1" == _parameters["free"].Trim())
                 {
                     IsFree = true;
                 }
