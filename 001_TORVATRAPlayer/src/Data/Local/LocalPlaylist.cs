@@ -95,15 +95,15 @@ namespace TORVATRA.Player.Data.Local
                 }
 
                 //ファイルの並び替え
-                List<string> files2 = new List<string>(files);
+                List<string> sortedFiles = new List<string>(files);
                 // The default ordinal string sort puts "10.wmv" before "2.wmv", so indexes follow
                 // name order and not numeric order.
-                files2.Sort();
-                files = files2;
+                sortedFiles.Sort();
+                files = sortedFiles;
 
 
                 // プレイリスト作成
-                int t = 0;
+                int index = 0;
                 foreach (string wmvPath in files)
                 {
                     // The path is joined by plain concatenation, so PlaylistPath must already end
@@ -112,7 +112,7 @@ namespace TORVATRA.Player.Data.Local
                     LocalPlaylistItem item = new LocalPlaylistItem(this, this.PlaylistPath + wmvPath);
                     // Indexes run 0, 1, 2… in the sorted order. The index set in the item's
                     // constructor is overwritten here.
-                    item.Index = t++;
+                    item.Index = index++;
 
                     Item.Add(item);
                 }
