@@ -85,8 +85,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
         /// <returns>再生プレイリストに一つも再生可能な要素がないならばtrueを返す</returns>
         public bool isAllNotPlay()
         {
-            var ii = GetFirstPlayItem();
-            return ii == null;
+            return GetFirstPlayItem() == null;
         }
 
 		/// <summary>再生ボタン押下時</summary>

@@ -32,7 +32,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		private static ErrorCodesAndType _errorType = new ErrorCodesAndType(MajorCode.PMM, MinorCode.ZZZEMPTY, ProcessType.PMMINIT);
 
 		// メインビューモデル
-		private MainLocalViewModel _mainViewMode = null;
+		private MainLocalViewModel _mainLocalViewModel = null;
 		//> メンバーフィールド
 		#endregion
 
@@ -40,11 +40,11 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		/// <summary>
 		/// コンストラクタ
 		/// </summary>
-		/// <param name="mainViewModel">メインビューモデル</param>
-		public MediaLocalModel(MainLocalViewModel mainViewMode)
-			: base(mainViewMode)
+		/// <param name="mainLocalViewModel">メインビューモデル</param>
+		public MediaLocalModel(MainLocalViewModel mainLocalViewModel)
+			: base(mainLocalViewModel)
 		{
-			_mainViewMode = mainViewMode;
+			_mainLocalViewModel = mainLocalViewModel;
 
 			//< チャプターリストメニューのコールバック登録
 			LocalPlaylistItem.PlayChackChangedProc = PlayChackChangedProc;
@@ -77,33 +77,32 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 						// When an update is mandatory, loading stops after the information window.
 						// Fresh player info is not fetched, base loading is skipped and a file
 						// passed from Explorer is not played.
-						_mainViewMode.ShowInformationWindow(local);
+						_mainLocalViewModel.ShowInformationWindow(local);
 						return;
 					}
 				}
 				EvteNorSettings.getInstance().LocalPlayerInfoSetVersion = null;
 			}
 			// ローカルプレーヤー情報取得
-			var GetPlayerInfo = new GetPlayerInfoModel(_mainViewMode);
-			GetPlayerInfo.execute();
+			new GetPlayerInfoModel(_mainLocalViewModel).execute();
 
 			// Base loading runs after the player info request starts and before any file passed
 			// from Explorer is opened.
 			base.MediaLoaded(parameter);
 
-			var f = LocalFileAssociationSettings.getInstance();
+			var fileAssociation = LocalFileAssociationSettings.getInstance();
 
 			// エクスプローラから渡されたファイルパスを再生する
-			if (!String.IsNullOrWhiteSpace(f.FileName))
+			if (!String.IsNullOrWhiteSpace(fileAssociation.FileName))
 			{
 				// Only .wmv paths are played here. Any other extension is ignored without a
 				// message.
-				if (f.FileName.HasExtension(".wmv"))
+				if (fileAssociation.FileName.HasExtension(".wmv"))
 				{
 					// wmvの場合は再生準備を行う
 					// 引数で渡されたのは既に登録済みのファイルなので、
 					// そのまま再生準備を行う
-					_mainViewMode.OpenFile.PlayWMVFile(f.CurrentPath + f.FileName);
+					_mainLocalViewModel.OpenFile.PlayWMVFile(fileAssociation.CurrentPath + fileAssociation.FileName);
 				}
 			}
 		}
@@ -118,11 +117,11 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 
 			// This relies on PlayInfo being a LocalPlayInfo. With any other type the "as" cast
 			// yields null and this line throws.
-			_mainViewMode.SeekBar.SeekBar.ChapterInfo = (_mainViewMode.PlayInfo as LocalPlayInfo).Chapter;
+			_mainLocalViewModel.SeekBar.SeekBar.ChapterInfo = (_mainLocalViewModel.PlayInfo as LocalPlayInfo).Chapter;
 
-			_mainViewMode.PlayListContext.ChapterList = (_mainViewMode.PlayInfo as LocalPlayInfo).Chapter.Item;
+			_mainLocalViewModel.PlayListContext.ChapterList = (_mainLocalViewModel.PlayInfo as LocalPlayInfo).Chapter.Item;
 
-			_mainViewMode.Chapter.ChangeStatus();
+			_mainLocalViewModel.Chapter.ChangeStatus();
 
 
 
@@ -135,7 +134,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 		{
 			base.Update(o, e);
 
-			_mainViewMode.Chapter.ChangeStatus();
+			_mainLocalViewModel.Chapter.ChangeStatus();
 		}
 
 		/// <summary>
@@ -147,15 +146,15 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 			base.Stop(obj);
 
 			// チャプターリストを空にする
-			if (_mainViewMode.SeekBar.SeekBar != null)
+			if (_mainLocalViewModel.SeekBar.SeekBar != null)
 			{
-				_mainViewMode.SeekBar.SeekBar.ChapterInfo = null;
+				_mainLocalViewModel.SeekBar.SeekBar.ChapterInfo = null;
 			}
 
 			// 選択中のアイテムが無ければウェルカム画面を表示する
-			if (_mainViewMode.SelectedPlaylistItem == null)
+			if (_mainLocalViewModel.SelectedPlaylistItem == null)
 			{
-				_mainViewMode.WelcomeWindowVisibility = Visibility.Visible;
+				_mainLocalViewModel.WelcomeWindowVisibility = Visibility.Visible;
 			}
 		}
 		#endregion

@@ -175,9 +175,9 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 				file = files[0];
 
 				// The extension is lowercased, so ".WMV" is accepted as well.
-				string name = file.Extension.ToLower();
+				string extension = file.Extension.ToLower();
 
-				if (!".wmv".Equals(name))
+				if (!".wmv".Equals(extension))
 				{
 					// ストップを解除する（全体表示に戻す）
 					if (isStop)
@@ -232,14 +232,14 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 					_mainViewModel.MediaElement.ClearSource();
 				}
 
-				bool? hantei = null;
+				bool? dialogResult = null;
 
 				// ダイアログを表示する
 				try
 				{
 					// A failure while showing the dialog gets its own message and log entry, then
 					// returns.
-					hantei = openFileDlg.ShowDialog();
+					dialogResult = openFileDlg.ShowDialog();
 				}
 				catch( Exception e )
 				{
@@ -252,7 +252,7 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 				}
 
 				// ファイルが選択されなかったら
-				if (hantei == null || hantei == false)
+				if (dialogResult == null || dialogResult == false)
 				{
 					// ストップを解除する（全体表示に戻す）
 					if (isStop)
@@ -269,10 +269,10 @@ namespace TORVATRA.Player.Silverlight.Model.ControlAPI
 
 				file = openFileDlg.File;
 
-				string name = file.Extension.ToLower();
+				string extension = file.Extension.ToLower();
 
 				// ファイルの拡張子がwmvなら
-				if (!".wmv".Equals(name))
+				if (!".wmv".Equals(extension))
 				{
 					// ストップを解除する（全体表示に戻す）
 					if (_mainViewModel.MediaElement.IsOpen == false)
