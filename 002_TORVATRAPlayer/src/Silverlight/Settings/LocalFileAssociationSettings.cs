@@ -42,16 +42,16 @@ namespace TORVATRA.Player.Silverlight.Settings{
 
 			SilverlightHost host = Application.Current.Host;
 			Query = host.Source.Query;
-			int index0 = Query.IndexOf("dir=");
-			if(index0 != -1)
+			int dirIndex = Query.IndexOf("dir=");
+			if(dirIndex != -1)
 			{
 				// The value runs from "dir=" up to the next "&" and is decoded after that, so an
 				// encoded "&" inside the path stays in it.
-				CurrentPath = Query.Substring(index0 + 4);
-				int index1 = CurrentPath.IndexOf('&');
-				if(index1 != -1)
+				CurrentPath = Query.Substring(dirIndex + 4);
+				int dirEnd = CurrentPath.IndexOf('&');
+				if(dirEnd != -1)
 				{
-					CurrentPath = CurrentPath.Substring(0, index1);
+					CurrentPath = CurrentPath.Substring(0, dirEnd);
 				}
 				CurrentPath = HttpUtility.UrlDecode(CurrentPath);
 				// A trailing separator is added so callers can simply append a file name. An empty
@@ -61,14 +61,14 @@ namespace TORVATRA.Player.Silverlight.Settings{
 					CurrentPath += isOSX ? '/' : '\\';
 				}
 			}
-			int index2 = Query.IndexOf("file=");
-			if(index2 != -1)
+			int fileIndex = Query.IndexOf("file=");
+			if(fileIndex != -1)
 			{
-				FileName = Query.Substring(index2 + 5);
-				int index3 = FileName.IndexOf('&');
-				if(index3 != -1)
+				FileName = Query.Substring(fileIndex + 5);
+				int fileEnd = FileName.IndexOf('&');
+				if(fileEnd != -1)
 				{
-					FileName = FileName.Substring(0, index3);
+					FileName = FileName.Substring(0, fileEnd);
 				}
 				FileName = HttpUtility.UrlDecode(FileName);
 			}
