@@ -50,12 +50,12 @@ namespace TORVATRA.Player.Data.WWW
                 {
                     // Every item is parsed before the duplicate check, so a malformed duplicate
                     // still fails the whole playlist.
-                    LODLivePlaylistItem work = new LODLivePlaylistItem(this, n);
+                    LODLivePlaylistItem item = new LODLivePlaylistItem(this, n);
                     // The first item with a given ProductID wins, and later duplicates are
                     // dropped.
-                    if ( ! this.Item.Any(n2 => ((LODLivePlaylistItem)n2).ProductID == work.ProductID) )
+                    if ( ! this.Item.Any(existing => ((LODLivePlaylistItem)existing).ProductID == item.ProductID) )
                     { 
-                        this.Item.Add(work);
+                        this.Item.Add(item);
                     }
                 }
             }

@@ -62,12 +62,12 @@ namespace TORVATRA.Player.Data.WWW
 
             log.Debug("プロモーションプレイリスト直接追加開始");
 
-            SamplePlaylistItem work = new SamplePlaylistItem(this, uriText, bitrate);
-            this.Item.Add(work);
+            SamplePlaylistItem item = new SamplePlaylistItem(this, uriText, bitrate);
+            this.Item.Add(item);
 
             log.Debug("プロモーションプレイリスト直接追加終了");
 
-            return work;
+            return item;
         }
 
         /// <summary>
