@@ -203,9 +203,8 @@ namespace TORVATRA.Player.Silverlight.ViewModel
             _control.Dispatcher.BeginInvoke(() =>
                                             {
                                                 // アニメーションを停止する
-                                                IMediaAnimation sa = Animation;
                                                 // Assumes Animation is not null when this runs.
-                                                sa.Stop();
+                                                Animation.Stop();
 
                                                 //エラーテロップ表示中でも、プレイリスト選択したら、状態を復活させる
                                                 WelcomeWindowVisibility = Visibility.Visible;
